@@ -101,8 +101,8 @@ Module Entrypoint
 
             AttachService.ThreadSafeLogCorrespondence(STR_Entrypoint, "addhandler..")
             'Attach the exception handlers.
-            AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Global.LorroZo.TELTANORNetBase.TELTANORExceptionManager.TELTANORUnhandledApplicationExceptionHandler
-            AddHandler System.Windows.Forms.Application.ThreadException, AddressOf Global.LorroZo.TELTANORNetBase.TELTANORExceptionManager.TELTANORThreadExceptionHandler
+            AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf TELTANORUnhandledExceptionHandler
+            AddHandler System.Windows.Forms.Application.ThreadException, AddressOf TELTANORThreadExceptionHandler
 
             'If we have command line parameters.. parse them into the TELTANORGlobal.CmdLineDictionary..
             If Not cmdArgs Is Nothing AndAlso cmdArgs.Length > 0 Then

@@ -99,7 +99,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                 Try
                     With ctl
                         .DataSource = dt
-                        If (display = DisplayMode.CODE_FIRST) Then
+                        If (display = DisplayMode.CodeFirst) Then
                             .DisplayMember = STR_DisplayCodeFirst
                         Else
                             .DisplayMember = STR_DisplayNameFirst
@@ -217,7 +217,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                 Try
                     With ctl
                         .DataSource = dt
-                        If (display = DisplayMode.CODE_FIRST) Then
+                        If (display = DisplayMode.CodeFirst) Then
                             .DisplayMember = STR_DisplayCodeFirst
                         Else
                             .DisplayMember = STR_DisplayNameFirst
@@ -563,7 +563,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                 Try
                     With ctl
                         .DataSource = dt
-                        If (display = DisplayMode.CODE_FIRST) Then
+                        If (display = DisplayMode.CodeFirst) Then
                             .DisplayMember = STR_DisplayCodeFirst
                         Else
                             .DisplayMember = STR_DisplayNameFirst

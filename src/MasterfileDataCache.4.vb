@@ -18,7 +18,7 @@ Partial Public NotInheritable Class MasterfileDataCache
         ''' <param name="customDescField">This would be the flag name of the file that holds the custom description of this school flag.
         ''' An example would be election districts.  We want 01- Paul Brown Stadium, Cincinnat, OH.  The customDescField field 
         ''' should hold Cincinnat in the example.</param>
-        Public Shared Shadows Sub PopulateComboBoxCustomDesc(ByVal dist As String, ByVal IncludeBlankLine As Boolean, ByVal includeZeroCode As Boolean, ByVal sortMode As MasterfileSortMode, ByVal display As DisplayMode, ByRef ctl As GUI.Controls.TELTANORComboBox, ByVal customDescField As String)
+        Public Shared Sub PopulateComboBoxCustomDesc(ByVal dist As String, ByVal IncludeBlankLine As Boolean, ByVal includeZeroCode As Boolean, ByVal sortMode As MasterfileSortMode, ByVal display As DisplayMode, ByRef ctl As GUI.Controls.TELTANORComboBox, ByVal customDescField As String)
             If Not String.IsNullOrEmpty(dist) Then
                 Try
                     Dim cacheKey As String = GetDistKey(dist)
@@ -144,7 +144,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                     Try
                         With ctl
                             .DataSource = retTable
-                            If display = DisplayMode.ByCodeFirst Then
+                            If display = DisplayMode.CodeFirst Then
                                 .DisplayMember = STR_DisplayCodeFirst
                             Else
                                 .DisplayMember = STR_DisplayNameFirst
@@ -536,7 +536,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                     Try
                         With ctl
                             .DataSource = retTable
-                            If display = DisplayMode.ByCodeFirst Then
+                            If display = DisplayMode.CodeFirst Then
                                 .DisplayMember = STR_DisplayCodeFirst
                             Else
                                 .DisplayMember = STR_DisplayNameFirst
@@ -708,7 +708,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                     Try
                         With ctl
                             .DataSource = retTable
-                            If display = DisplayMode.ByCodeFirst Then
+                            If display = DisplayMode.CodeFirst Then
                                 .DisplayMember = STR_DisplayCodeFirst
                             Else
                                 .DisplayMember = STR_DisplayNameFirst

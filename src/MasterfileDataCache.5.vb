@@ -525,7 +525,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                             ' The list is bound only after the blank and "no code" rows are added
                             ' and the sort is done, so the control never shows a partial list.
                             .DataSource = dt
-                            If display = DisplayMode.CodeThenName Then
+                            If display = DisplayMode.CodeFirst Then
                                 .DisplayMember = STR_DisplayCodeFirst
                             Else
                                 .DisplayMember = STR_DisplayNameFirst
@@ -672,7 +672,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                             ' The list is bound after the display text is built and the sort is
                             ' done.
                             .DataSource = dt
-                            If display = DisplayMode.CodeThenName Then
+                            If display = DisplayMode.CodeFirst Then
                                 .DisplayMember = STR_DisplayCodeFirst
                             Else
                                 .DisplayMember = STR_DisplayNameFirst

@@ -7,7 +7,7 @@ Imports LorroZo.Databases.PERPAY
 
 Partial Public NotInheritable Class MasterfileDataCache
     Partial Public Class MENU_USERS_CACHE
-        Inherits DistrictDrivenMasterfileBaseClass(Of MENU_USERS_CACHE, MENU.USERS)
+        Inherits DistrictDrivenMasterfileBaseClass(Of MENU_USERS_CACHE, LorroZo.Databases.MENU.USERS)
 
         Protected Overrides ReadOnly Property CodeSpecInt() As MasterfileCodeSpec
             Get

@@ -65,7 +65,7 @@ Partial Public NotInheritable Class MasterfileDataCache
             _resultDT = newDataTable
             Dim module_level As String = GetType(LorroZo.Databases.PERPAY.D_PC_SCHEDULE).DeclaringType.Name
             Dim section_name As String = GetType(LorroZo.Databases.PERPAY.D_PC_SCHEDULE).Name
-            SendLookupCommand(ServerApps.QQCC, ServerModules.QCC, ServerTasks.XDS, "05", "01", "00", key,
+            MasterfileCommands.SendLookupCommand(MasterfileCommands.ServerApps.QQCC, MasterfileCommands.ServerModules.QCC, MasterfileCommands.ServerTasks.XDS, "05", "01", "00", key,
                               module_level, section_name, _resultDT, AddressOf ProcessGetScheduleRecords)
 
             Return _resultDT
@@ -192,11 +192,11 @@ Partial Public NotInheritable Class MasterfileDataCache
                     End Try
 
 
-                    _socketBusy = False
+                    MasterfileCommands._socketBusy = False
                 Case "04"
-                    _socketBusy = False
+                    MasterfileCommands._socketBusy = False
                 Case Else
-                    _socketBusy = False
+                    MasterfileCommands._socketBusy = False
             End Select
         End Sub
 
@@ -315,7 +315,7 @@ Partial Public NotInheritable Class MasterfileDataCache
             _resultDT = newDataTable
             Dim module_level As String = GetType(LorroZo.Databases.PERPAY.D_SCHEDULE).DeclaringType.Name
             Dim section_name As String = GetType(LorroZo.Databases.PERPAY.D_SCHEDULE).Name
-            SendLookupCommand(ServerApps.QQCC, ServerModules.QCC, ServerTasks.XDS, "05", "01", "00", key,
+            MasterfileCommands.SendLookupCommand(MasterfileCommands.ServerApps.QQCC, MasterfileCommands.ServerModules.QCC, MasterfileCommands.ServerTasks.XDS, "05", "01", "00", key,
                               module_level, section_name, _resultDT, AddressOf ProcessGetScheduleRecords)
 
             Return _resultDT

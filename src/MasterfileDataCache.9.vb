@@ -285,7 +285,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                     With ctl
                         '--- finally assign
                         .DataSource = cbTable
-                        If display = DisplayMode.Code Then
+                        If display = DisplayMode.CodeFirst Then
                             .DisplayMember = STR_DisplayCodeFirst
                         Else
                             .DisplayMember = STR_DisplayNameFirst
@@ -414,7 +414,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                     With ctl
                         '--- finally assign
                         .DataSource = cbTable
-                        If display = DisplayMode.Code Then
+                        If display = DisplayMode.CodeFirst Then
                             .DisplayMember = STR_DisplayCodeFirst
                         Else
                             .DisplayMember = STR_DisplayNameFirst

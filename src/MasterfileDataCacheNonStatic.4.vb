@@ -277,7 +277,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                 Try
                     With ctl
                         .DataSource = ResultTable
-                        If display = DisplayMode.ByCode Then
+                        If display = DisplayMode.CodeFirst Then
                             .DisplayMember = STR_DisplayCodeFirst
                         Else
                             .DisplayMember = STR_DisplayNameFirst
@@ -380,7 +380,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                 Try
                     With ctl
                         .DataSource = ResultTable
-                        If display = DisplayMode.ByCode Then
+                        If display = DisplayMode.CodeFirst Then
                             .DisplayMember = STR_DisplayCodeFirst
                         Else
                             .DisplayMember = STR_DisplayNameFirst
@@ -530,7 +530,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                 Try
                     With ctl
                         .DataSource = ResultTable
-                        If display = DisplayMode.ByCode Then
+                        If display = DisplayMode.CodeFirst Then
                             .DisplayMember = STR_DisplayCodeFirst
                         Else
                             .DisplayMember = STR_DisplayNameFirst

@@ -8,7 +8,6 @@ Imports LorroZo.TELTANORNetDatabases
 Imports LorroZo.TELTANORNetBase
 Imports LorroZo.TELTANORNetBase.TELTANORGlobal
 
-Imports LorroZo.TELTANORNetBase.IMasterfileRetriever
 
 #End Region
 

@@ -11,7 +11,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
         ''' <param name="IncludeBlankLine"></param>
         ''' <param name="includeZeroCode"></param>
         ''' <param name="ctl"></param>
-        Public Sub PopulateComboBoxCustomDesc(ByVal dist As String, ByVal IncludeBlankLine As Boolean, ByVal includeZeroCode As Boolean, ByVal sortMode As MasterfileSortMode, ByVal display As DisplayMode, ByRef ctl As GUI.Controls.TELTANORComboBox, ByVal customDescField As String)
+        Public Overloads Sub PopulateComboBoxCustomDesc(ByVal dist As String, ByVal IncludeBlankLine As Boolean, ByVal includeZeroCode As Boolean, ByVal sortMode As MasterfileSortMode, ByVal display As DisplayMode, ByRef ctl As GUI.Controls.TELTANORComboBox, ByVal customDescField As String)
             ' An empty district leaves the control as it is.
             If (String.IsNullOrEmpty(dist)) Then Exit Sub
 

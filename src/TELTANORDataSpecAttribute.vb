@@ -1,6 +1,8 @@
 'this class mirrors the class in a code file in QSSNETBase, because namespaces
 'could not be shared between files.
 
+Namespace Global.LorroZo.TELTANORNetBase
+
 Public Class TELTANORDataSpecAttribute : Inherits Attribute
 
     Public Property CodeLength() As Integer
@@ -34,3 +36,5 @@ Public Class TELTANORDataSpecAttribute : Inherits Attribute
     End Sub
 
 End Class
+
+End Namespace

@@ -1,5 +1,5 @@
 Imports System.Threading
-Imports LorroZo.WCFServices.SocketManager
+Imports LorroZo.WCFServices.Services.SocketManager
 Imports LorroZo.Sockets
 Imports LorroZo.Sockets.TELTANORDataPacketBase
 Imports LorroZo.TELTANORNetBase.TELTANORGlobal

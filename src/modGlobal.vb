@@ -384,7 +384,7 @@ Public Module modGlobal
                 If logFileName.Length < 1 Then
                     ' The yyMMdd date plus milliseconds since midnight make the name differ
                     ' between runs started at different moments.
-                    logFileName = teltanorPath & My.Application.Info.AssemblyName & "LOG" & Format$(Now, "yyMMdd") & Trim(Str(CInt(Timer * 1000))) & ".txt"
+                    logFileName = teltanorPath & My.Application.Info.AssemblyName & "LOG" & Format$(Now, "yyMMdd") & Trim(Str(CInt(DateAndTime.Timer * 1000))) & ".txt"
                 End If
                 'should generate a unique log for every run of the program
 
@@ -406,7 +406,7 @@ Public Module modGlobal
                 If Err.Number <> 0 Then
                     'This means we have a system level error (can't open files)
                     If logFileName.Length < 1 Then
-                        logFileName = teltanorPath & My.Application.Info.AssemblyName & "LOG" & Format$(Now, "yyMMdd") & Trim(Str(CInt(Timer * 1000))) & ".txt"
+                        logFileName = teltanorPath & My.Application.Info.AssemblyName & "LOG" & Format$(Now, "yyMMdd") & Trim(Str(CInt(DateAndTime.Timer * 1000))) & ".txt"
                     End If
                     glngLogFile = FreeFile()
 
@@ -433,7 +433,7 @@ Public Module modGlobal
             ' Timer is seconds since midnight, so 45296.789 s becomes 45296789. Below it is
             ' divided back, formatted 0000.0000 and cut to its right 9 characters, giving
             ' 5296.7890.
-            lngLogTime = CInt(Timer * 1000)
+            lngLogTime = CInt(DateAndTime.Timer * 1000)
 
             strOutput = Space(300)
 
