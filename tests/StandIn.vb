@@ -2,7 +2,7 @@
 
 ''' <summary>The stand-in MF01 server, run once per test run in this process on a copy of its data.</summary>
 Public Class StandIn
-    Public Const Port As Integer = 19500
+    Public Shared ReadOnly Port As Integer = FreePort()
     Public Shared DataFolder As String
     Private Shared _thread As Threading.Thread
 
@@ -24,6 +24,14 @@ Public Class StandIn
             Next
         End SyncLock
     End Sub
+
+    ''' <summary>A port nobody listens on, so that runs side by side do not meet.</summary>
+    Public Shared Function FreePort() As Integer
+        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        l.Start()
+        FreePort = CType(l.LocalEndpoint, Net.IPEndPoint).Port
+        l.Stop()
+    End Function
 
     Private Shared Sub CopyFolder(source As String, target As String)
         IO.Directory.CreateDirectory(target)

@@ -3,7 +3,7 @@ Public Class WcfClient
     Implements IAttachService.IClientMessageCallback, IDisposable
 
     Private Shared _host As System.ServiceModel.ServiceHost
-    Public Shared ReadOnly Port As Integer = 18733
+    Public Shared ReadOnly Port As Integer = StandIn.FreePort()
 
     Public ReadOnly Messages As New Concurrent.BlockingCollection(Of String)
     Public ReadOnly Service As IAttachService

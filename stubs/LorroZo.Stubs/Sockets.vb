@@ -212,6 +212,7 @@ Namespace Global.LorroZo.Sockets
         End Sub
 
         Private Sub Run(connectPacket As TELTANORCommandPacket)
+            Dim reply As TELTANORCommandPacket
             Try
                 Dim ar As IAsyncResult = _tcp.BeginConnect(ServerIP, ServerPort, Nothing, Nothing)
                 If Not ar.AsyncWaitHandle.WaitOne(CONNECT_TIMEOUT_MS) Then
@@ -221,7 +222,7 @@ Namespace Global.LorroZo.Sockets
                 _stream = _tcp.GetStream()
                 Write(connectPacket)
                 _tcp.ReceiveTimeout = CONNECT_TIMEOUT_MS
-                Dim reply As TELTANORCommandPacket = TELTANORCommandPacket.Decode(_stream)
+                reply = TELTANORCommandPacket.Decode(_stream)
                 _tcp.ReceiveTimeout = 0
                 _SocketKeys = BuildKeys(reply)
             Catch ex As Exception
@@ -239,6 +240,7 @@ Namespace Global.LorroZo.Sockets
             If Proxy IsNot Nothing Then
                 Proxy.RaiseConnected(SocketKeys)
                 Proxy.RaiseStatusUpdate("Connected to " & ServerVersionInfo)
+                Proxy.RaiseDataReceived(reply) ' the server's welcome is the first data on the socket
             End If
 
             Try
