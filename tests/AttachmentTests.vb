@@ -1,5 +1,6 @@
 Imports LorroZo.WCFServices.Services.AttachmentObjects
 
+
 ''' <summary>Attachments on MF01 (J8), the viewer (J9) and sockets for a client (J7), through the WCF service against the stand-in server.</summary>
 Public Class AttachmentTests
 
@@ -70,6 +71,25 @@ Public Class AttachmentTests
             Loop
             Assert.Contains(seen, Function(m) m.StartsWith("SocketConnected"))
             Assert.Contains(seen, Function(m) m.StartsWith("SocketDataReceived"))
+        End Using
+    End Sub
+
+End Class
+
+Public Class AttachmentViewerTests
+
+    <Fact>
+    Public Sub DisplayStartsTheViewerWithTheAttachmentsName()
+        Dim log = IO.Path.Combine(IO.Directory.GetCurrentDirectory, "TELTANORNetAttachmentsManager.log")
+        IO.File.Delete(log)
+        Using client As New WcfClient
+            Dim token = client.Service.Connect("Purchasing")
+            client.Service.DisplayAttachment(token, IAttachService.AttachmentAppID.AccountsPayable, IAttachService.AttachmentDocType.APY_Requisition, "000001", "39", "08", 2)
+            For i = 1 To 100
+                If IO.File.Exists(log) Then Exit For
+                Threading.Thread.Sleep(100)
+            Next
+            Assert.Contains("1.2.000001.39.08.Purchasing.2", IO.File.ReadAllText(log))
         End Using
     End Sub
 
