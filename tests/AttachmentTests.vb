@@ -71,6 +71,8 @@ Public Class AttachmentTests
             Loop
             Assert.Contains(seen, Function(m) m.StartsWith("SocketConnected"))
             Assert.Contains(seen, Function(m) m.StartsWith("SocketDataReceived"))
+            client.Service.TriggerSocketcallback(token, "relayed")
+            Assert.Equal("SocketConnected relayed", client.NextMessage())
         End Using
     End Sub
 
