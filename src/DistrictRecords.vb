@@ -70,7 +70,6 @@ Public Class DistrictRecords
                     ' non-numeric No, the catch ends the whole loop, and rows already added
                     ' stay.
                     If UserSecurityManager.USERSEC_CHGDIS.HasAccess(CInt(holdRecs(loopCount).No)) Then .Item("Access") = "Y"
-                    .AcceptChanges()
                 End With
 
                 Me.glDistrictsDataSet.Rows.Add(newDatarow)

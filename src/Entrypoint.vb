@@ -114,8 +114,8 @@ Module Entrypoint
                 End If
             Else
                 ' With no arguments, PORT and SID are taken from the string resources instead.
-                TELTANORGlobal.CmdLineDictionary.Add("PORT", TELTANORGlobal.GetTELTANORStringRes("PORT"))
-                TELTANORGlobal.CmdLineDictionary.Add("SID", TELTANORGlobal.GetTELTANORStringRes("SID"))
+                TELTANORGlobal.CmdLineDictionary("PORT") = TELTANORGlobal.GetTELTANORStringRes("PORT")
+                TELTANORGlobal.CmdLineDictionary("SID") = TELTANORGlobal.GetTELTANORStringRes("SID")
             End If
 
             AttachService.ThreadSafeLogCorrespondence(STR_Entrypoint, "delegates..")

@@ -37,7 +37,7 @@ Public Class GlobalServerCalls
         End Try
 
         Dim ShortTask As ConstantsAndStructures.TELTANORDataStructures.ServerTaskInfo = New ConstantsAndStructures.TELTANORDataStructures.ServerTaskInfo("GLD", "GLD", "GENERAL")
-        Entrypoint._MySocketProxy.SendCommand(ShortTask, New ConstantsAndStructures.TELTANORDataStructures.ServerCommandInfo(ShortTask, "04", "06", "00", "N", DisKey))
+        Entrypoint._MySocketProxy.SendCommand(ShortTask, New ConstantsAndStructures.TELTANORDataStructures.ServerCommandInfo(ShortTask, "04", "06", "00", "N", DisKey), AddressOf ProcessGetDistrictRecord, AddressOf HandleTimeout)
 
         ' Returns the shared record created at the start of this call.
         Return _DistrictRec
@@ -46,7 +46,7 @@ Public Class GlobalServerCalls
 
 
     Private Shared Sub ProcessGetDistrictRecord(ByVal sender As Object, ByRef MH As TELTANORNetBase.TELTANORSocketProxy.MessageHeaderNET, ByVal strInfo As String, ServerReqStatus As TELTANORNetBase.TELTANORSocketProxy.ServerRequestStatus)
-
+        If MH.strStatus = "02" Then _DistrictRec = New GLDSYS.DISTRICT(Mid(strInfo, 1, CInt(MH.strRec_Size)))
     End Sub
 
     ''' <summary>
@@ -54,12 +54,18 @@ Public Class GlobalServerCalls
     ''' </summary>
     Friend Shared Function GetDistrictRecords() As LorroZo.Databases.GLDSYS.DISTRICT()
 
+        _Districts = New GLDSYS.DISTRICT() {}
+        Dim ShortTask As New ConstantsAndStructures.TELTANORDataStructures.ServerTaskInfo("GLD", "GLD", "GENERAL")
+        Entrypoint._MySocketProxy.SendCommand(ShortTask, New ConstantsAndStructures.TELTANORDataStructures.ServerCommandInfo(ShortTask, "04", "06", "00", "N", Space(7)), AddressOf ProcessGetDistrictRecords, AddressOf HandleTimeout)
         Return _Districts
 
     End Function
 
     Private Shared Sub ProcessGetDistrictRecords(ByVal sender As Object, ByRef MH As TELTANORNetBase.TELTANORSocketProxy.MessageHeaderNET, ByVal strInfo As String, ServerReqStatus As TELTANORNetBase.TELTANORSocketProxy.ServerRequestStatus)
-
+        If MH.strStatus <> "02" Then Return
+        For i As Integer = 0 To CInt(MH.strNum_Recs) - 1
+            _Districts = _Districts.Concat({New GLDSYS.DISTRICT(Mid(strInfo, i * CInt(MH.strRec_Size) + 1, CInt(MH.strRec_Size)))}).ToArray
+        Next
 
     End Sub
 

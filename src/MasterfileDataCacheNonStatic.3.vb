@@ -313,6 +313,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
             _resultDT = newDataTable
             Dim myAssembly As String = GetType(D_PC_SCHEDULE).DeclaringType().Name()
             Dim myKlass As String = GetType(D_PC_SCHEDULE).Name()
+            Entrypoint._MySocketProxy.SendCommand(Entrypoint._MySocketProxy.TaskInfo, New LorroZo.ConstantsAndStructures.TELTANORDataStructures.ServerCommandInfo(Entrypoint._MySocketProxy.TaskInfo, "05", "01", "00", "N", recprefix) With {.Database = myAssembly, .RecordName = myKlass}, AddressOf ProcessGetScheduleRecords, AddressOf HandleScheduleTimeout)
 
             Return _resultDT
         End Function
@@ -580,6 +581,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
             _resultDT = newDataTable
             Dim myAssembly As String = GetType(D_SCHEDULE).DeclaringType().Name()
             Dim myKlass As String = GetType(D_SCHEDULE).Name()
+            Entrypoint._MySocketProxy.SendCommand(Entrypoint._MySocketProxy.TaskInfo, New LorroZo.ConstantsAndStructures.TELTANORDataStructures.ServerCommandInfo(Entrypoint._MySocketProxy.TaskInfo, "05", "01", "00", "N", recprefix) With {.Database = myAssembly, .RecordName = myKlass}, AddressOf ProcessGetScheduleRecords, AddressOf HandleScheduleTimeout)
 
             Return _resultDT
 

@@ -451,6 +451,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
             ' The caller supplies the table. It must already have the display columns plus a
             ' column for every public field of K that ProcessMasterfileRecords copies.
             _resultDT = newDataTable
+            Entrypoint._MySocketProxy.SendCommand(Entrypoint._MySocketProxy.TaskInfo, New LorroZo.ConstantsAndStructures.TELTANORDataStructures.ServerCommandInfo(Entrypoint._MySocketProxy.TaskInfo, "05", "01", "00", "N", strAllRecords) With {.Database = DatabaseName, .RecordName = RecordName}, AddressOf ProcessMasterfileRecords, AddressOf HandleMasterFileTimeout)
 
             Return (_resultDT)
 

@@ -297,6 +297,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
         _MasterfileRecs = New DataTable()
         _MasterfileRecs.Columns.Add("FileName", Type.GetType("System.String"))
         _MasterfileRecs.Columns.Add("DateTime", Type.GetType("System.String"))
+        Entrypoint._MySocketProxy.SendCommand(Entrypoint._MySocketProxy.TaskInfo, New LorroZo.ConstantsAndStructures.TELTANORDataStructures.ServerCommandInfo(Entrypoint._MySocketProxy.TaskInfo, "05", "01", "00", "N", Space(89)) With {.Database = "SYSCTL", .RecordName = "M_MASTERFILES"}, AddressOf ProcessMasterfileMasterRecords, AddressOf HandlMasterfileMasterRecordsTimeout)
     End Sub
 
     Private Shared Sub ProcessMasterfileMasterRecords(ByVal sender As Object, ByRef MH As TELTANORSocketProxy.MessageHeaderNET, ByVal strInfo As String, ByVal ServerReqStatus As TELTANORSocketProxy.ServerRequestStatus)

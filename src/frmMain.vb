@@ -5,10 +5,11 @@ Imports System.ComponentModel
 Public Class frmMain
     Implements LorroZo.TELTANORNetBase.ITerminator
     Dim stopRequested As Boolean = False
-    Private WithEvents worker As New BackgroundWorker
+    Private WithEvents worker As New BackgroundWorker With {.WorkerSupportsCancellation = True}
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles btnMF01.Click
-
+        Entrypoint._UseMF01 = True
+        btnMF01.Enabled = False : Button3.Enabled = True : worker.RunWorkerAsync()
     End Sub
 
     ''' <summary>
@@ -77,6 +78,7 @@ Public Class frmMain
     End Sub
 
     Private Sub btnHR01_Click(sender As Object, e As EventArgs) Handles btnHR01.Click
-
+        Entrypoint._UseMF01 = False
+        btnMF01.Enabled = False : Button3.Enabled = True : worker.RunWorkerAsync()
     End Sub
 End Class

@@ -42,11 +42,25 @@ Namespace Global.LorroZo.QSSNETBase
 
         Public Shared Sub TELTANORStartUp(showSplash As Boolean, appNumber As Integer, options As Integer)
             Started = True
+            ' The framework keeps its user data folders; the masterfile caches write to MasterFiles in them.
+            IO.Directory.CreateDirectory(IO.Path.Combine(TELTANORGlobal.TELTANORPathDataIXSARIXUser, "MasterFiles"))
+            IO.Directory.CreateDirectory(IO.Path.Combine(TELTANORGlobal.TELTANORPathDataQCCUser, "MasterFiles"))
             TELTANORGlobal.AddStatus(5, "Startup " & TELTANORGlobal.ApplicationFriendlyName)
         End Sub
 
+        ''' <summary>Connects the task's proxy to the control-center server: PORT and SID from the command line, else the string resources; HOST from the string resources.</summary>
         Public Sub SetupCommsWCF(taskInfo As ServerTaskInfo, version As String)
-            ClientSocket = New TELTANORSocketProxy With {.TaskInfo = taskInfo}
+            Dim args As Dictionary(Of String, String) = TELTANORGlobal.CmdLineDictionary
+            Dim port As String = If(args.ContainsKey("PORT"), args("PORT"), TELTANORGlobal.GetTELTANORStringRes("PORT"))
+            Dim sid As String = If(args.ContainsKey("SID"), args("SID"), TELTANORGlobal.GetTELTANORStringRes("SID"))
+            Dim proxy As New TELTANORSocketProxy With {.TaskInfo = taskInfo}
+            Try
+                proxy.Connect(TELTANORGlobal.GetTELTANORStringRes("HOST"), CInt(port), sid)
+            Catch ex As Exception
+                TELTANORGlobal.AddStatus(1, "Control center on port " & port & " not reached: " & ex.Message)
+                Throw
+            End Try
+            ClientSocket = proxy
         End Sub
     End Class
 

@@ -1,6 +1,7 @@
 ' Stand-in for the maker's framework library LorroZo.TELTANORNetBase (not available): called members only.
 Imports System.Drawing
 Imports LorroZo.ConstantsAndStructures.TELTANORDataStructures
+Imports LorroZo.Sockets
 
 Namespace Global.LorroZo.TELTANORNetBase
 
@@ -152,8 +153,61 @@ Namespace Global.LorroZo.TELTANORNetBase
         Public Property QCCClientSessionID As Integer
         Public Property ServerDataType As String = ""
         Public Property TaskInfo As ServerTaskInfo
+        ''' <summary>How long SendCommand waits for each reply packet before the timeout sub is called.</summary>
+        Public Property TimeoutSeconds As Integer = 30
 
+        Private _tcp As System.Net.Sockets.TcpClient
+        Private ReadOnly _sendLock As New Object
+
+        ''' <summary>
+        ''' Opens the TCP connection (LorroZo.Sockets packet framing) and sends the connect packet with the
+        ''' task and "SID=sid"; the server's answer "SessionID=n;..." gives QCCClientSessionID. Throws when it fails.
+        ''' </summary>
+        Public Sub Connect(host As String, port As Integer, sid As String)
+            _tcp = New System.Net.Sockets.TcpClient(System.Net.Sockets.AddressFamily.InterNetwork)
+            _tcp.Connect(host, port)
+            _tcp.ReceiveTimeout = TimeoutSeconds * 1000
+            Write(New TELTANORCommandPacket(TELTANORDataPacketBase.TELTANORPacketTypes.Command, TaskInfo.Task_App, TaskInfo.Task_Module, TaskInfo.Task_Task, "00", "00", "00", "SID=" & sid, True, True))
+            Dim reply As TELTANORCommandPacket = TELTANORCommandPacket.Decode(_tcp.GetStream)
+            For Each part As String In reply.Message.Split(";"c)
+                If part.StartsWith("SessionID=") Then QCCClientSessionID = CInt(part.Substring(10))
+            Next
+            Handle = host & "." & port & "." & QCCClientSessionID
+            TELTANORGlobal.AddStatus(5, "Control center " & host & ":" & port & " session " & QCCClientSessionID & " (" & reply.Message & ")")
+        End Sub
+
+        Private Sub Write(packet As TELTANORCommandPacket)
+            Dim bytes As Byte() = packet.Encode()
+            _tcp.GetStream.Write(bytes, 0, bytes.Length)
+        End Sub
+
+        ''' <summary>
+        ''' Sends the command and hands every reply packet to handler, in order, until the final one
+        ''' (any status but 00, 01 and 02); returns after it. When a reply does not come within
+        ''' TimeoutSeconds (or the connection ends) the connection is closed and timeoutHandler is called.
+        ''' </summary>
         Public Sub SendCommand(task As ServerTaskInfo, command As ServerCommandInfo, Optional handler As ReplyHandler = Nothing, Optional timeoutHandler As Action(Of Object) = Nothing)
+            SyncLock _sendLock
+                Write(New TELTANORCommandPacket(TELTANORDataPacketBase.TELTANORPacketTypes.ServerCommand, task.Task_App, task.Task_Module, task.Task_Task,
+                                                command.Cmd, command.Opt, command.Status, command.Message, command.Flag = "Y", True, command.Database, command.RecordName))
+                Do
+                    Dim reply As TELTANORCommandPacket
+                    Try
+                        reply = TELTANORCommandPacket.Decode(_tcp.GetStream)
+                    Catch ex As IO.IOException
+                        _tcp.Close()
+                        TELTANORGlobal.AddStatus(1, "Control center: no reply to Cmd " & command.Cmd & " Opt " & command.Opt & " (" & ex.Message & ")")
+                        If timeoutHandler IsNot Nothing Then timeoutHandler(Me)
+                        Exit Sub
+                    End Try
+                    Dim final As Boolean = Array.IndexOf({"00", "01", "02"}, reply.Status) < 0
+                    Dim MH As New MessageHeaderNET With {.strCmd = reply.Cmd, .strOpt = reply.Opt, .strStatus = reply.Status,
+                                                         .strNum_Recs = reply.CommandInfo.Num_Recs, .strRec_Size = reply.CommandInfo.Rec_Size}
+                    Dim status As ServerRequestStatus = If(Not final, ServerRequestStatus.Pending, If(reply.Status = "03", ServerRequestStatus.Completed, ServerRequestStatus.Failed))
+                    If handler IsNot Nothing Then handler(Me, MH, reply.Message, status)
+                    If final Then Exit Sub
+                Loop
+            End SyncLock
         End Sub
     End Class
 
@@ -198,6 +252,9 @@ Namespace Global.LorroZo.ConstantsAndStructures
             Public Status As String
             Public Flag As String
             Public Message As String
+            ''' <summary>For masterfile lookups (Cmd 05): the database and record named in the packet.</summary>
+            Public Database As String
+            Public RecordName As String
             Public Sub New(task As ServerTaskInfo, cmd As String, opt As String, status As String, flag As String, message As String)
                 Me.Task = task : Me.Cmd = cmd : Me.Opt = opt : Me.Status = status : Me.Flag = flag : Me.Message = message
             End Sub
