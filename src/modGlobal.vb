@@ -169,7 +169,7 @@ Public Module modGlobal
     End Function
 
     Public Function GetConnectedClientNames() As String()
-        Return AttachService.GetActiveClientNames()
+        Return If(AttachService.GetActiveClientNames(), New String() {})
     End Function
 
     Public Sub ClearConnectedClientList()
