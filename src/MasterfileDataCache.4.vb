@@ -166,7 +166,7 @@ Partial Public NotInheritable Class MasterfileDataCache
         ''' This nukes a particular district from the cache
         ''' </summary>
         ''' <param name="dist">The district to flush data for</param>
-        Public Shared Shadows Sub ClearMasterfiles(ByVal dist As String)
+        Public Shared Overloads Sub ClearMasterfiles(ByVal dist As String)
             ' A null or empty dist empties the whole cache, every district and district/year
             ' table, rather than doing nothing.
             If String.IsNullOrEmpty(dist) = True Then

@@ -13,7 +13,7 @@ Partial Public NotInheritable Class MasterfileDataCache
         Inherits MasterfileBaseClass(Of T, K)
 
 #Region "Clear Cache"
-        Public Shared Sub ClearMasterfiles(ByVal dist As String, ByVal year As String)
+        Public Overloads Shared Sub ClearMasterfiles(ByVal dist As String, ByVal year As String)
             ' Does nothing unless both dist and year are set.
             If Not String.IsNullOrEmpty(dist) AndAlso Not String.IsNullOrEmpty(year) Then  'Ok Does not do anything if dist and year are not set
                 Dim key As String = GetDistFYKey(dist, year)

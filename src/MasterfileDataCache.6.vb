@@ -523,7 +523,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                 Return MasterfileType.YearDriven
             End Get
         End Property
-        Shared Sub ClearMasterfiles(ByVal year As String)
+        Overloads Shared Sub ClearMasterfiles(ByVal year As String)
             '-- if year is blank then all years are cleared
             If String.IsNullOrEmpty(year) Then
                 _mySingleton._internalDS = New System.Data.DataSet

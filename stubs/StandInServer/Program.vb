@@ -85,7 +85,8 @@ Public Module Program
             Select Case request.Cmd
                 Case "20"
                     Return AttachmentCommand.Handle(request, session)
-                ' Case "05" : masterfile lookups
+                Case "05"
+                    Return MasterfileCommand.Handle(request)
                 Case Else
                     Return New List(Of TELTANORCommandPacket) From {ErrorReply(request, "Unknown command " & request.Cmd)}
             End Select
