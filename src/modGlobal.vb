@@ -169,7 +169,7 @@ Public Module modGlobal
     End Function
 
     Public Function GetConnectedClientNames() As String()
-        Return If(AttachService.GetActiveClientNames(), New String() {})
+        Return AttachService.GetActiveClientNames()
     End Function
 
     Public Sub ClearConnectedClientList()

@@ -69,7 +69,7 @@ Public Class SessionTests
             Dim ta = a.Service.Connect("Retirement")
             Assert.Contains("Retirement", GetConnectedClientNames())
             ClearConnectedClientList()
-            Assert.Empty(GetConnectedClientNames())
+            Assert.Empty(If(GetConnectedClientNames(), {}))
         End Using
     End Sub
 

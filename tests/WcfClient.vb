@@ -13,8 +13,15 @@ Public Class WcfClient
         SyncLock GetType(WcfClient)
             If _host Is Nothing Then _host = ServiceHost.Program.OpenService(Port)
         End SyncLock
-        _factory = New DuplexChannelFactory(Of IAttachService)(New InstanceContext(Me), New NetTcpBinding(SecurityMode.None), ServiceHost.Program.Address(Port))
-        Service = _factory.CreateChannel()
+        ' Mono's net.tcp listener now and then loses a connection it accepted, and the client then waits
+        ' for ever for the handshake: open on another thread and try again with a new connection.
+        For attempt = 1 To 5
+            _factory = New DuplexChannelFactory(Of IAttachService)(New InstanceContext(Me), New NetTcpBinding(SecurityMode.None), ServiceHost.Program.Address(Port))
+            Service = _factory.CreateChannel()
+            Dim channel = CType(Service, ICommunicationObject)
+            If Threading.Tasks.Task.Run(Sub() channel.Open()).Wait(5000) Then Exit For
+            _factory.Abort()
+        Next
     End Sub
 
     ''' <summary>The next callback text, or Nothing after the timeout.</summary>

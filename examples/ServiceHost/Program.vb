@@ -58,7 +58,7 @@ Public Module Program
                 End If
             Case "disconnect" : DisconnectMF01Socket("ServiceHost")
             Case "clients"
-                For Each name In GetConnectedClientNames()
+                For Each name In If(GetConnectedClientNames(), {})
                     Console.WriteLine(name)
                 Next
             Case "clearclients" : ClearConnectedClientList()

@@ -83,6 +83,8 @@ Public Module Program
     Private Function Dispatch(request As TELTANORCommandPacket, session As ClientSession) As List(Of TELTANORCommandPacket)
         Try
             Select Case request.Cmd
+                Case "04"
+                    Return ControlCenter.Handle(request)
                 Case "20"
                     Return AttachmentCommand.Handle(request, session)
                 Case "05"
