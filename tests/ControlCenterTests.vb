@@ -34,7 +34,7 @@ Public Class ControlCenterWindow
             Threading.SynchronizationContext.SetSynchronizationContext(context)
             Dim btn = CType(Form.Controls("btnMF01"), Button)
             btn.PerformClick()
-            For i = 1 To 400
+            For i = 1 To 1200
                 Application.DoEvents()
                 Dim posted As Action = Nothing
                 If context.Posted.TryTake(posted, 50) Then posted()

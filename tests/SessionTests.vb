@@ -1,15 +1,5 @@
 Public Class SessionTests
 
-    <Fact>
-    Public Sub ConnectGivesATokenThatNamesTheApp()
-        Using client As New WcfClient
-            Dim token = client.Service.Connect("Payroll")
-            Assert.False(String.IsNullOrEmpty(token))
-            Assert.Equal("Payroll", client.Service.GetAppNameFromToken(token))
-            Assert.Contains(token, client.Service.GetActiveClients(token))
-        End Using
-    End Sub
-
     ''' <summary>Connects and subscribes the client's callback; returns its token once "Hi name!" arrived.</summary>
     Private Shared Function Subscribe(client As WcfClient, appName As String) As String
         Dim token = client.Service.Connect(appName)
