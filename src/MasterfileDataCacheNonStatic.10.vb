@@ -215,6 +215,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
             End Try
 
             'continue with existing logic
+            Dim structureTable As DataTable = Nothing
             Try
 
                 Dim theType As Type = GetType(K)
@@ -222,9 +223,9 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                 Dim theKey As String
                 theKey = GetYearKey(year)
                 If GettingAllMasterfiles = True Then theKey = GetAllKey()
-                Dim tmpTable As DataTable = GetStructureAsDataTableExpanded(theObject, theKey)
+                structureTable = GetStructureAsDataTableExpanded(theObject, theKey)
 
-                _internalDS.Tables.Add(tmpTable)
+                _internalDS.Tables.Add(structureTable)
 
                 'NOTE:  At this point we retrieve code/id/desc/dist
                 Dim msg As String = "Masterfile Data Cache Start Get: " & (theType.Name) & " for year: " & year
@@ -232,7 +233,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
 
                 sw = Stopwatch.StartNew()
 
-                dt = GetMasterFileRecords("", year, tmpTable, "")
+                dt = GetMasterFileRecords("", year, structureTable, "")
 
                 sw.Stop()
 
@@ -241,6 +242,8 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                 TELTANORGlobal.AddStatus(5, msg)
 
             Catch ex As Exception
+                ' A failed fetch takes its empty table out again, so a later call asks the server again.
+                If _internalDS.Tables.IndexOf(structureTable) >= 0 Then _internalDS.Tables.Remove(structureTable)
             End Try
 
             Return dt
@@ -498,7 +501,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
         Public Shared Function Encrypt(ByVal stringToEncrypt As String, ByVal key As String) As String
             DES.Key = MD5Hash(key)
             DES.Mode = CipherMode.ECB
-            Dim Buffer As Byte() = ASCIIEncoding.ASCII.GetBytes(stringToEncrypt)
+            Dim Buffer As Byte() = Encoding.UTF8.GetBytes(stringToEncrypt)
             Return Convert.ToBase64String(DES.CreateEncryptor().TransformFinalBlock(Buffer, 0, Buffer.Length))
         End Function
 
@@ -507,7 +510,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                 DES.Key = MD5Hash(key)
                 DES.Mode = CipherMode.ECB
                 Dim Buffer As Byte() = Convert.FromBase64String(encryptedString)
-                Return ASCIIEncoding.ASCII.GetString(DES.CreateDecryptor().TransformFinalBlock(Buffer, 0, Buffer.Length))
+                Return Encoding.UTF8.GetString(DES.CreateDecryptor().TransformFinalBlock(Buffer, 0, Buffer.Length))
             Catch ex As Exception
                 Return Nothing
             End Try

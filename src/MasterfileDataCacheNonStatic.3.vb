@@ -229,6 +229,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                 'empty dataset... don't try to create
             End Try
 
+            Dim structureTable As DataTable = Nothing
             Try
                 ' This instance is used only to describe the record structure. D_PC_SCHEDULE
                 ' must have a constructor taking one string.
@@ -240,11 +241,12 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                 ' instead of building a new table.
                 If GettingAllMasterfiles Then tblName = GetAllKey()
 
-                Dim structureTable As DataTable = GetStructureAsDataTableExpanded(retrieverObject, tblName)
+                structureTable = GetStructureAsDataTableExpanded(retrieverObject, tblName)
                 _internalDS.Tables.Add(structureTable)
                 newTable = GetScheduleRecords(dist, year, structureTable)
             Catch ex As Exception
-
+                ' A failed fetch takes its empty table out again, so a later call asks the server again.
+                If _internalDS.Tables.IndexOf(structureTable) >= 0 Then _internalDS.Tables.Remove(structureTable)
             End Try
 
             Return newTable
@@ -457,8 +459,9 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
         Private Shared Sub HandleScheduleTimeout(ByVal sender As Object)
             'things are setup to allow errors to cancel out of subsequent seq # calls
             'so.... 
-            'do nothing for now....
+            'only release the busy flag set by a 00/01 reply....
             'calling program will have to retry...but that should be ok unless some other erro occurs on the server after that point
+            _IsProcessing = False
         End Sub
     End Class
 
@@ -501,17 +504,19 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                 'empty dataset... don't try to create
             End Try
 
+            Dim structureTable As DataTable = Nothing
             Try
                 Dim retrieverObject As IMasterfileRetriever = CType(Activator.CreateInstance(GetType(D_PC_SCHEDULE), New Object() {String.Empty}), IMasterfileRetriever)
                 Dim tblName As String = GetDistFYKey(dist, year)
 
                 If GettingAllMasterfiles Then tblName = GetAllKey()
 
-                Dim structureTable As DataTable = GetStructureAsDataTableExpanded(retrieverObject, tblName)
+                structureTable = GetStructureAsDataTableExpanded(retrieverObject, tblName)
                 _internalDS.Tables.Add(structureTable)
                 newTable = GetScheduleRecords(dist, year, structureTable)
             Catch ex As Exception
-
+                ' A failed fetch takes its empty table out again, so a later call asks the server again.
+                If _internalDS.Tables.IndexOf(structureTable) >= 0 Then _internalDS.Tables.Remove(structureTable)
             End Try
 
             Return newTable
@@ -581,7 +586,13 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
             _resultDT = newDataTable
             Dim myAssembly As String = GetType(D_SCHEDULE).DeclaringType().Name()
             Dim myKlass As String = GetType(D_SCHEDULE).Name()
-            Entrypoint._MySocketProxy.SendCommand(Entrypoint._MySocketProxy.TaskInfo, New LorroZo.ConstantsAndStructures.TELTANORDataStructures.ServerCommandInfo(Entrypoint._MySocketProxy.TaskInfo, "05", "01", "00", "N", recprefix) With {.Database = myAssembly, .RecordName = myKlass}, AddressOf ProcessGetScheduleRecords, AddressOf HandleScheduleTimeout)
+            Try
+                Entrypoint._MySocketProxy.SendCommand(Entrypoint._MySocketProxy.TaskInfo, New LorroZo.ConstantsAndStructures.TELTANORDataStructures.ServerCommandInfo(Entrypoint._MySocketProxy.TaskInfo, "05", "01", "00", "N", recprefix) With {.Database = myAssembly, .RecordName = myKlass}, AddressOf ProcessGetScheduleRecords, AddressOf HandleScheduleTimeout)
+            Catch ex As Exception
+                ' No request went out, so no reply will clear the flag.
+                _IsProcessing = False
+                Throw
+            End Try
 
             Return _resultDT
 

@@ -23,7 +23,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
         ''' Handles each server reply by MH.strStatus. "00" and "01" mark the load as running,
         ''' and "02" carries a batch of packed records. "03" ends the load and carries a
         ''' timestamp, while "04" or any other status also ends it. _IsProcessing stays True
-        ''' until one of the ending statuses arrives.
+        ''' until one of the ending statuses arrives or the request times out.
         ''' </summary>
         Private Sub ProcessGetScheduleRecords(ByVal sender As Object, ByRef MH As MessageHeaderNET, ByVal strInfo As String, ByVal ServerReqStatus As ServerRequestStatus)
             Select Case MH.strStatus
@@ -152,7 +152,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
             End Select
         End Sub
         Private Shared Sub HandleScheduleTimeout(ByVal sender As Object)
-
+            _IsProcessing = False
         End Sub
     End Class
 

@@ -105,7 +105,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                     Return (ret)
                 End If
 
-                str.PadRight(RecordSize)
+                str = str.PadRight(RecordSize)
                 ret = UninitializedTypedDLLObjectInterface.StringToObject(str, MasterfileDataCacheNonStatic.GetServerDataType)
 
             Catch ex As Exception
@@ -400,7 +400,8 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
         ''' <summary>
         ''' Waits while another request on any master file holds the shared flag, pumping
         ''' messages so replies and the UI keep running, then claims the flag. The flag is
-        ''' cleared only by status 03, 04 or an unknown status in ProcessMasterfileRecords.
+        ''' cleared by status 03, 04 or an unknown status in ProcessMasterfileRecords, by the
+        ''' timeout, or here when the request cannot be sent (the error is then passed on).
         ''' </summary>
         Protected Function GetMasterFileRecords(District As String, Year As String, ByRef newDataTable As DataTable, Optional AdditionalParms As String = "") As DataTable
 
@@ -443,6 +444,8 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                         Mid$(strAllRecords, 87, 2) = Year
                     End If
                 End If
+                ' A Mid$ statement never lengthens the string, so extra parameters widen it to 108 first.
+                If AdditionalParms <> "" Then strAllRecords = strAllRecords.PadRight(108, " ")
                 Mid$(strAllRecords, 89, 20) = AdditionalParms.PadRight(20, " ")
             Catch ex As Exception
 
@@ -451,7 +454,13 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
             ' The caller supplies the table. It must already have the display columns plus a
             ' column for every public field of K that ProcessMasterfileRecords copies.
             _resultDT = newDataTable
-            Entrypoint._MySocketProxy.SendCommand(Entrypoint._MySocketProxy.TaskInfo, New LorroZo.ConstantsAndStructures.TELTANORDataStructures.ServerCommandInfo(Entrypoint._MySocketProxy.TaskInfo, "05", "01", "00", "N", strAllRecords) With {.Database = DatabaseName, .RecordName = RecordName}, AddressOf ProcessMasterfileRecords, AddressOf HandleMasterFileTimeout)
+            Try
+                Entrypoint._MySocketProxy.SendCommand(Entrypoint._MySocketProxy.TaskInfo, New LorroZo.ConstantsAndStructures.TELTANORDataStructures.ServerCommandInfo(Entrypoint._MySocketProxy.TaskInfo, "05", "01", "00", "N", strAllRecords) With {.Database = DatabaseName, .RecordName = RecordName}, AddressOf ProcessMasterfileRecords, AddressOf HandleMasterFileTimeout)
+            Catch ex As Exception
+                ' No request went out, so no reply will clear the flag.
+                _IsProcessing = False
+                Throw
+            End Try
 
             Return (_resultDT)
 
@@ -611,6 +620,8 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
         End Sub
 
         Private Shared Sub HandleMasterFileTimeout(sender As Object)
+
+            _IsProcessing = False
 
         End Sub
 

@@ -26,6 +26,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
             'Gets the records from the datase
             Dim dtReturn As DataTable = Nothing
             Dim DLLType As Type
+            Dim structureTable As DataTable = Nothing
 
             Try
                 DLLType = GetType(K)
@@ -37,10 +38,9 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
 
                 'Build the Masterfile Code Dataset with NO RECORDS
                 Dim emptyKey As String = GetAllKey()
-                Dim structureTable As DataTable = GetStructureAsDataTableExpanded(rDLLType, emptyKey)
+                structureTable = GetStructureAsDataTableExpanded(rDLLType, emptyKey)
                 ' The table is registered under the all key before any records are fetched. If the
-                ' fetch below throws, the key still exists, so later Contains checks skip loading
-                ' and read this table as it stands.
+                ' fetch below throws, the Catch takes it out again, so a later call loads again.
                 _internalDS.Tables.Add(structureTable)
 
                 Dim statusMsg As String = "Masterfile Data Cache Start Get: " + DLLType.Name
@@ -56,7 +56,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                 LorroZo.TELTANORNetBase.TELTANORGlobal.AddStatus(LorroZo.TELTANORNetBase.TELTANORGlobal.EnumStatusLevelType.INFORMATION, statusMsg)
 
             Catch ex As Exception
-
+                If _internalDS.Tables.IndexOf(structureTable) >= 0 Then _internalDS.Tables.Remove(structureTable)
             End Try
 
             Return dtReturn
@@ -617,6 +617,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
             End Try
 
             'We don't have the ALL Records; call the DLL to get the records
+            Dim structureTable As DataTable = Nothing
             Try
                 Dim DLLType As Type
 
@@ -632,7 +633,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                     'we are getting the all code list; use the empty key
                     dist_site_Key = GetAllKey()
                 End If
-                Dim structureTable As DataTable = GetStructureAsDataTableExpanded(rDLLType, dist_site_Key)
+                structureTable = GetStructureAsDataTableExpanded(rDLLType, dist_site_Key)
                 _internalDS.Tables.Add(structureTable)
 
 
@@ -650,7 +651,8 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                 LorroZo.TELTANORNetBase.TELTANORGlobal.AddStatus(LorroZo.TELTANORNetBase.TELTANORGlobal.EnumStatusLevelType.INFORMATION, statusMsg)
 
             Catch ex As Exception
-
+                ' A failed fetch takes its empty table out again, so a later call asks the server again.
+                If _internalDS.Tables.IndexOf(structureTable) >= 0 Then _internalDS.Tables.Remove(structureTable)
             End Try
 
             Return dtReturn

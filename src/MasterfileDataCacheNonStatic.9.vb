@@ -763,6 +763,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
 
             ' Otherwise, we have to go to the server!!
             Dim retDT As DataTable = Nothing
+            Dim structureTable As DataTable = Nothing
             Try
                 ' create the object that manages the object
                 Dim masterfileType As Type = GetType(K)
@@ -779,21 +780,20 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                 End If
 
                 ' build the structure (based of the instance of the structure coming back from the DLL)
-                Dim dt As DataTable = MasterfileDataCacheNonStatic.GetStructureAsDataTableExpanded(objInst, districtYearKey)
+                structureTable = MasterfileDataCacheNonStatic.GetStructureAsDataTableExpanded(objInst, districtYearKey)
 
                 ' add the structure to our dataset
-                _internalDS.Tables.Add(dt)
+                _internalDS.Tables.Add(structureTable)
 
-                ' The empty structure table is already in the cache at this point, so if the fetch
-                ' below fails it stays there and later calls see the key as present and do not
-                ' retry.
+                ' The empty structure table is already in the cache at this point; if the fetch
+                ' below throws, the Catch takes it out again, so a later call retries.
                 Dim msgIn As String = "Masterfile Data Cache Start Get: " & masterfileType.Name & " for district: " & dist & " year: " & year
                 TELTANORNetBase.TELTANORGlobal.AddStatus(TraceSwitch.TracePriority.Two, msgIn)
 
                 ' Check timing against TELTANOR Status event comments
                 MasterfileDataCacheNonStatic.sw = System.Diagnostics.Stopwatch.StartNew
                 ' call the function to perform the actual pull data from the database
-                retDT = GetMasterFileRecords(dist, year, dt, "")
+                retDT = GetMasterFileRecords(dist, year, structureTable, "")
                 ' sw is a shared field of MasterfileDataCacheNonStatic, so loads running at the
                 ' same time overwrite one another's timing.
                 MasterfileDataCacheNonStatic.sw.Stop()
@@ -803,6 +803,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                 TELTANORNetBase.TELTANORGlobal.AddStatus(TraceSwitch.TracePriority.Two, msgIn)
 
             Catch ex As Exception
+                If _internalDS.Tables.IndexOf(structureTable) >= 0 Then _internalDS.Tables.Remove(structureTable)
             End Try
             ' Nothing when creating or fetching fails.
             Return (retDT)

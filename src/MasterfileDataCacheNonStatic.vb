@@ -131,7 +131,8 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                             If File.Exists(strFile) Then
                                 File.Delete(strFile)
                             End If
-                            Exit For
+                            ' Go on to the next cache, so every out-of-date masterfile is cleared.
+                            Continue For
                         End If
                     Catch ex As Exception
 
@@ -172,7 +173,8 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
         Dim fieldType As Type = Nothing
         Dim fields As FieldInfo() = objType.GetFields()
         Dim dt As New DataTable(obj.GetType().Name)
-        Dim values(fields.Length - 1) As Object
+        ' The record's values follow the seven combo columns.
+        Dim values(fields.Length + 6) As Object
 
         dt.Columns.Add(STR_ComboCode, Type.GetType("System.String"))
         dt.Columns.Add(STR_ComboName, Type.GetType("System.String"))
@@ -183,7 +185,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
         dt.Columns.Add(STR_DllRecord, Type.GetType("System.String"))
 
         If fields IsNot Nothing Then
-            Dim idx As Integer = 0
+            Dim idx As Integer = 7
             For Each fi As FieldInfo In fields
                 If fi.Name <> "Tag" AndAlso fi.Name <> "ExtraData" AndAlso fi.Name <> "IsDirty" Then
                     fieldType = fi.FieldType
@@ -192,6 +194,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                     idx += 1
                 End If
             Next
+            ReDim Preserve values(idx - 1)
             dt.Rows.Add(values)
         End If
         Return dt
@@ -297,7 +300,13 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
         _MasterfileRecs = New DataTable()
         _MasterfileRecs.Columns.Add("FileName", Type.GetType("System.String"))
         _MasterfileRecs.Columns.Add("DateTime", Type.GetType("System.String"))
-        Entrypoint._MySocketProxy.SendCommand(Entrypoint._MySocketProxy.TaskInfo, New LorroZo.ConstantsAndStructures.TELTANORDataStructures.ServerCommandInfo(Entrypoint._MySocketProxy.TaskInfo, "05", "01", "00", "N", Space(89)) With {.Database = "SYSCTL", .RecordName = "M_MASTERFILES"}, AddressOf ProcessMasterfileMasterRecords, AddressOf HandlMasterfileMasterRecordsTimeout)
+        Try
+            Entrypoint._MySocketProxy.SendCommand(Entrypoint._MySocketProxy.TaskInfo, New LorroZo.ConstantsAndStructures.TELTANORDataStructures.ServerCommandInfo(Entrypoint._MySocketProxy.TaskInfo, "05", "01", "00", "N", Space(89)) With {.Database = "SYSCTL", .RecordName = "M_MASTERFILES"}, AddressOf ProcessMasterfileMasterRecords, AddressOf HandlMasterfileMasterRecordsTimeout)
+        Catch ex As Exception
+            ' No request went out, so no reply will clear the flag.
+            _IsProcessing = False
+            Throw
+        End Try
     End Sub
 
     Private Shared Sub ProcessMasterfileMasterRecords(ByVal sender As Object, ByRef MH As TELTANORSocketProxy.MessageHeaderNET, ByVal strInfo As String, ByVal ServerReqStatus As TELTANORSocketProxy.ServerRequestStatus)
@@ -341,6 +350,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
     End Sub
 
     Private Shared Sub HandlMasterfileMasterRecordsTimeout(ByVal sender As Object)
+        _IsProcessing = False
     End Sub
 
 #Region "DM Masterfiles"
