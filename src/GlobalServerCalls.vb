@@ -23,8 +23,8 @@ Public Class GlobalServerCalls
         _DistrictRec = New GLDSYS.DISTRICT
         Dim DisKey As String = ""
 
-        ' Any failure while building the key is swallowed. The command below is still sent,
-        ' with the key left as spaces or only partly filled.
+        ' A key that cannot be built (a district of Nothing) sends nothing and returns the blank
+        ' record.
         Try
             'Build Key
             DisKey = DisKey.PadRight(7, " "c)
@@ -33,7 +33,7 @@ Public Class GlobalServerCalls
             Mid$(DisKey, 1, 3) = District.PadLeft(3, "0"c)
             Mid$(DisKey, 4, 4) = GetFourDigitYear(Year)
         Catch ex As Exception
-
+            Return _DistrictRec
         End Try
 
         Dim ShortTask As ConstantsAndStructures.TELTANORDataStructures.ServerTaskInfo = New ConstantsAndStructures.TELTANORDataStructures.ServerTaskInfo("GLD", "GLD", "GENERAL")

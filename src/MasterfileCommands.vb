@@ -58,11 +58,13 @@ Public Class MasterfileCommands
                 _isConnecting = True 'set a flag to prevent object being created repeatedly
                 LogCorrespondence("Service", "Sending connect request: " & System.Enum.GetName(GetType(IAttachService.ServerType), SERVER_TYPE) & "/" & System.Enum.GetName(GetType(IAttachService.ServerNames), SERVER_NAME))
                 _MF01Proxy = SocketManager.CreateSocket(SERVER_TYPE, SERVER_NAME, _MF01CB, "")
+                ' No socket means no connect, error or disconnect event will clear the flag.
+                If _MF01Proxy Is Nothing Then _isConnecting = False
 
             End If
 
         Catch ex As Exception
-
+            _isConnecting = False
         End Try
     End Sub
 
@@ -79,7 +81,7 @@ Public Class MasterfileCommands
     ''' <param name="OPT"></param>
     ''' <param name="STATUS"></param>
     ''' <param name="MSG"></param>
-    ''' <returns></returns>
+    ''' <returns>False when no connection was made or the socket was lost before the reply ended.</returns>
     Friend Shared Function SendLookupCommand(taskAPP As MasterfileCommands.ServerApps, taskMODULE As MasterfileCommands.ServerModules, taskTASK As MasterfileCommands.ServerTasks, CMD As String,
                                      OPT As String, STATUS As String, MSG As String, database As String, record_name As String, ByRef pMasterfileRecs As DataTable) As Boolean
         ' Sends with no callback, so DataReceived packets for this request are dropped.
@@ -109,11 +111,12 @@ Public Class MasterfileCommands
 
             If IsConnected = False Then
                 InitMF01Socket()
-                ' This loop ends only once the ClientConnected handler sets IsConnected. A socket
-                ' error or a disconnect does not end it.
-                While Not IsConnected
+                ' This loop ends once the ClientConnected handler sets IsConnected, or a socket
+                ' error or a disconnect clears _isConnecting; the request then fails below.
+                While Not IsConnected AndAlso _isConnecting
                     System.Windows.Forms.Application.DoEvents()
                 End While
+                If Not IsConnected Then Throw New InvalidOperationException("MF01 socket is not connected")
             End If
 
 
@@ -127,18 +130,20 @@ Public Class MasterfileCommands
 
             LorroZo.TELTANORNet.LogCorrespondence("Service", "Packet to server: " & MyMFPacket.ToString)
             _MF01Proxy.SendToServer(MyMFPacket)
-            ' Nothing in this class clears _socketBusy. This wait and the one at the top end only
-            ' when other code sets it to False.
-            While _socketBusy = True
+            ' The reply callback clears _socketBusy when the reply ends. A socket error or a
+            ' disconnect ends this wait too, and the request fails below.
+            While _socketBusy = True AndAlso IsConnected
                 System.Windows.Forms.Application.DoEvents()
             End While
             _MF01Proxy.StopListening()
+            If _socketBusy Then Throw New InvalidOperationException("MF01 socket lost before the reply ended")
 
         Catch ex As Exception
+            ' A failed request frees the socket for the next one and reports False.
+            _socketBusy = False
+            Return False
         End Try
 
-        ' Always returns True, even when an exception was swallowed above, so callers cannot use
-        ' the result to detect failure.
         Return True
 
 

@@ -221,7 +221,7 @@ Partial Public NotInheritable Class MasterfileDataCache
         ''' </remarks>
         Public Shared Function GetLinkedStaDedProfile(ByVal dist As String, ByVal IncludeBlankLine As Boolean, ByVal SendAll As Boolean) As DataTable
             ' The blank row, if asked for, goes in before any imported rows. Any exception returns
-            ' whatever has been built so far.
+            ' Nothing.
             Dim dt As New DataTable
             Try
                 Dim DistrictLinkedTable As DataTable = Nothing
@@ -281,7 +281,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                     End Try
                 Next
             Catch ex As Exception
-
+                Return Nothing
             End Try
             Return dt
         End Function

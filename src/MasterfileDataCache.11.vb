@@ -80,9 +80,9 @@ Partial Public NotInheritable Class MasterfileDataCache
 				Next
 
 			Catch ex As Exception
+				' A failure returns Nothing, not whatever was built so far.
+				Return Nothing
 			End Try
-			' Errors are swallowed throughout, so a failure returns whatever was built so far,
-			' possibly a table with no columns.
 			Return dt
 
 		End Function
@@ -268,9 +268,8 @@ Partial Public NotInheritable Class MasterfileDataCache
 
 
 				Dim whereClause As String
-				' The year goes into this filter as given, while the link filter below pads it
-				' to two digits.
-				whereClause = "MdsYrNo='" & year & "' and MdsDiNo='" & "00" & "'"
+				' The year is padded to two digits here as in the link filter below.
+				whereClause = "MdsYrNo='" & year.PadLeft(2, "0"c) & "' and MdsDiNo='" & "00" & "'"
 				If Not SendAll Then
 					' Without SendAll, only rows whose MdsSeqNo is '01' are considered.
 					whereClause += " and MdsSeqNo='01'"
@@ -302,8 +301,9 @@ Partial Public NotInheritable Class MasterfileDataCache
 				Next
 
 			Catch ex As Exception
+				' A failure returns Nothing, not whatever was built so far.
+				Return Nothing
 			End Try
-			' Errors are swallowed, so a failure returns whatever was built so far.
 			Return dt
 
 		End Function

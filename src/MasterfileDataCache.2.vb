@@ -275,7 +275,8 @@ Partial Public NotInheritable Class MasterfileDataCache
             Try
                 ' The filter is a fixed-width field of 89 spaces: district at positions 81-82,
                 ' year at 87-88, extra parameters from 89. A Mid$ statement only overwrites
-                ' and never changes the string's length.
+                ' and never changes the string's length, so the field is widened to 108 for
+                ' extra parameters.
                 strFilter = strFilter.PadRight(89, " "c)
                 ' A Nothing District or Year throws on .Length. The Catch swallows it and the
                 ' command is still sent with whatever the filter held at that point.
@@ -317,6 +318,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                         End If
                     End If
                 End If
+                If AdditionalParms <> "" Then strFilter = strFilter.PadRight(108, " "c)
                 Mid$(strFilter, 89, 20) = AdditionalParms.PadRight(20, " "c)
             Catch ex As Exception
 
@@ -328,12 +330,12 @@ Partial Public NotInheritable Class MasterfileDataCache
             _resultDT = newDataTable
 
             Dim myCmd As New Action(Of QSSTCPClientProxy, TELTANORCommandPacket)(AddressOf _MF01CB_DataReceived)
-            MasterfileCommands.SendLookupCommand(MasterfileCommands.ServerApps.QQCC, MasterfileCommands.ServerModules.QCC,
+            If Not MasterfileCommands.SendLookupCommand(MasterfileCommands.ServerApps.QQCC, MasterfileCommands.ServerModules.QCC,
                                                  MasterfileCommands.ServerTasks.XDS, "05", "01", "00", strFilter,
-                                                 DatabaseName, RecordName, _MasterfileRecs, myCmd)
+                                                 DatabaseName, RecordName, _MasterfileRecs, myCmd) Then Return Nothing
 
-            ' This returns the same table that was passed in. It holds only the rows that
-            ' _MF01CB_DataReceived has added by the time SendLookupCommand returns.
+            ' This returns the same table that was passed in, or Nothing when the request failed. It
+            ' holds only the rows that _MF01CB_DataReceived has added by the time SendLookupCommand returns.
             Return _resultDT
         End Function
 
@@ -627,7 +629,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                 Dim newDataTable As DataTable = GetStructureAsDataTableExpanded(item, strKey)
                 ' The key table is added before the request is sent. The callers only fetch
                 ' when the table is missing, so they will not ask again even if no records
-                ' came back.
+                ' came back; a failed request takes it out again, so a later call retries.
                 _internalDS.Tables.Add(newDataTable)
 
                 Dim Msg As String = "Masterfile Data Cache Start Get: " & recordType.Name
@@ -636,6 +638,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                 sw = Stopwatch.StartNew()
                 ' Empty district and year leave positions 81-82 and 87-88 as spaces.
                 GetRecordsFromDatabase = GetMasterFileRecords("", "", newDataTable)
+                If GetRecordsFromDatabase Is Nothing Then _internalDS.Tables.Remove(newDataTable)
                 sw.Stop()
 
                 ' The elapsed time is logged as a TimeSpan, so 1500 ms shows as

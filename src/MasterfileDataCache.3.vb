@@ -468,8 +468,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                 End If
 
                 ' The empty structure is added to the cache before the fetch. If the fetch
-                ' throws, the table stays cached, and later Contains checks will not load it
-                ' again.
+                ' fails, the table is taken out again, so a later call loads it again.
                 Dim tempdt As DataTable = GetStructureAsDataTableExpanded(srvCon, strTableName)
                 _internalDS.Tables.Add(tempdt)
                 Dim tempstmt As String = "Masterfile Data Cache Start Get: " + cltType.Name + " for district: " + dist
@@ -477,6 +476,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                 sw = Stopwatch.StartNew()
 
                 dt = GetMasterFileRecords(dist, "", tempdt, "")
+                If dt Is Nothing Then _internalDS.Tables.Remove(tempdt)
 
                 sw.Stop()
                 ' With 1500 ms elapsed, the log shows 00:00:01.5000000.

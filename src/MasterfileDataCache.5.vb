@@ -104,8 +104,8 @@ Partial Public NotInheritable Class MasterfileDataCache
                     key = GetAllKey()
                 End If
                 ' This empty structure table goes into the cache before any rows are fetched. If
-                ' the fetch below throws, the table stays under this key, so later calls find it
-                ' and do not query again until it is cleared.
+                ' the fetch below fails, the table is taken out again, so a later call queries
+                ' again.
                 Dim MasterFileDT As DataTable = GetStructureAsDataTableExpanded(ymf, key)
                 _internalDS.Tables.Add(MasterFileDT)
                 Dim SB As String
@@ -114,6 +114,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                 sw = Stopwatch.StartNew
                 '''''Gets the actual Masterfile data and adds it into the Masterfile data structure 
                 dt = GetMasterFileRecords(dist, year, MasterFileDT, "")
+                If dt Is Nothing Then _internalDS.Tables.Remove(MasterFileDT)
                 sw.Stop()
                 ' The elapsed time is shown as a TimeSpan string, e.g. 1500 ms becomes
                 ' "00:00:01.5000000".
@@ -407,8 +408,8 @@ Partial Public NotInheritable Class MasterfileDataCache
                     Key = GetAllKey()
                 End If
 
-                ' The structure table is cached before the fetch. If GetMasterFileRecords throws,
-                ' this empty table stays under the key and later calls will not query again.
+                ' The structure table is cached before the fetch. If GetMasterFileRecords fails,
+                ' the table is taken out again, so a later call queries again.
                 Dim MasterFileDT As DataTable = GetStructureAsDataTableExpanded(ymf, Key)
                 _internalDS.Tables.Add(MasterFileDT)
                 Dim SB As String
@@ -417,6 +418,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                 sw = Stopwatch.StartNew
                 '''''Gets the actual Masterfile data and adds it into the Masterfile data structure 
                 dt = GetMasterFileRecords(String.Empty, year, MasterFileDT, "")
+                If dt Is Nothing Then _internalDS.Tables.Remove(MasterFileDT)
                 sw.Stop()
                 SB = "Masterfile Data Cache End Get: " & kType.Name & "*************************" & TimeSpan.FromMilliseconds(sw.ElapsedMilliseconds).ToString
                 TELTANORGlobal.AddStatus(LogLevel.Info, SB)

@@ -17,7 +17,7 @@ Partial Public NotInheritable Class MasterfileDataCache
         Public Shared Function Encrypt(ByVal stringToEncrypt As String, ByVal key As String) As String
             DES.Key = MD5Hash(key)
             DES.Mode = Security.Cryptography.CipherMode.ECB
-            Dim Buffer As Byte() = System.Text.ASCIIEncoding.ASCII.GetBytes(stringToEncrypt)
+            Dim Buffer As Byte() = System.Text.Encoding.UTF8.GetBytes(stringToEncrypt)
             Return Convert.ToBase64String(DES.CreateEncryptor().TransformFinalBlock(Buffer, 0, Buffer.Length))
         End Function
 
@@ -26,7 +26,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                 DES.Key = MD5Hash(key)
                 DES.Mode = Security.Cryptography.CipherMode.ECB
                 Dim Buffer As Byte() = Convert.FromBase64String(encryptedString)
-                Return System.Text.ASCIIEncoding.ASCII.GetString(DES.CreateDecryptor().TransformFinalBlock(Buffer, 0, Buffer.Length))
+                Return System.Text.Encoding.UTF8.GetString(DES.CreateDecryptor().TransformFinalBlock(Buffer, 0, Buffer.Length))
             Catch ex As System.Exception
                 Return Nothing
             End Try

@@ -87,9 +87,9 @@ Partial Public NotInheritable Class MasterfileDataCache
                     mylinkedDT.Rows.Add(dr)
                 End If
                 ' Only rows stored under district '00' are candidates. The dist argument is
-                ' checked only against the link table below. The year goes into this filter
-                ' exactly as passed, with no padding.
-                Dim testfilter As String = "MpsDiNo ='00' and MpsYrNo ='" & year & "'"
+                ' checked only against the link table below. The year is padded to two digits
+                ' here as in the link filter, so "8" finds '08'.
+                Dim testfilter As String = "MpsDiNo ='00' and MpsYrNo ='" & year.PadLeft(2, "0"c) & "'"
                 ' Without SendAll only sequence '01' rows are kept, which gives one row per
                 ' schedule. SendAll keeps every sequence row.
                 If (SendAll = False) Then
@@ -116,9 +116,9 @@ Partial Public NotInheritable Class MasterfileDataCache
                     End Try
                 Next
             Catch ex As Exception
-
+                ' After an exception this returns Nothing, not the rows imported before it.
+                Return Nothing
             End Try
-            ' After an exception this returns whatever rows were imported before it.
             Return mylinkedDT
         End Function
 
@@ -521,9 +521,11 @@ Partial Public NotInheritable Class MasterfileDataCache
                 End If
                 Dim mydt As DataTable = MasterfileDataCache.GetStructureAsDataTableExpanded(mf, KeyName)
 
-                ' The table is cached before GetScheduleRecords fills it.
+                ' The table is cached before GetScheduleRecords fills it, and taken out again if
+                ' the request fails.
                 _internalDS.Tables.Add(mydt)
                 result = GetScheduleRecords(dist, year, mydt)
+                If result Is Nothing Then _internalDS.Tables.Remove(mydt)
 
             Catch ex As Exception
 

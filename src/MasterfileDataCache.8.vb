@@ -65,8 +65,9 @@ Partial Public NotInheritable Class MasterfileDataCache
             _resultDT = newDataTable
             Dim module_level As String = GetType(LorroZo.Databases.PERPAY.D_PC_SCHEDULE).DeclaringType.Name
             Dim section_name As String = GetType(LorroZo.Databases.PERPAY.D_PC_SCHEDULE).Name
-            MasterfileCommands.SendLookupCommand(MasterfileCommands.ServerApps.QQCC, MasterfileCommands.ServerModules.QCC, MasterfileCommands.ServerTasks.XDS, "05", "01", "00", key,
-                              module_level, section_name, _resultDT, AddressOf ProcessGetScheduleRecords)
+            ' Nothing when the request failed.
+            If Not MasterfileCommands.SendLookupCommand(MasterfileCommands.ServerApps.QQCC, MasterfileCommands.ServerModules.QCC, MasterfileCommands.ServerTasks.XDS, "05", "01", "00", key,
+                              module_level, section_name, _resultDT, AddressOf ProcessGetScheduleRecords) Then Return Nothing
 
             Return _resultDT
         End Function
@@ -262,10 +263,11 @@ Partial Public NotInheritable Class MasterfileDataCache
                 End If
                 mstable = GetStructureAsDataTableExpanded(tempDatabase, mstablekey)
                 ' The table is registered before it is filled, because rows arrive through the
-                ' callback.
+                ' callback, and taken out again if the request fails.
                 _internalDS.Tables.Add(mstable)
 
                 ret_val = GetScheduleRecords(dist, year, mstable)
+                If ret_val Is Nothing Then _internalDS.Tables.Remove(mstable)
 
 
             Catch ex As Exception
@@ -315,8 +317,9 @@ Partial Public NotInheritable Class MasterfileDataCache
             _resultDT = newDataTable
             Dim module_level As String = GetType(LorroZo.Databases.PERPAY.D_SCHEDULE).DeclaringType.Name
             Dim section_name As String = GetType(LorroZo.Databases.PERPAY.D_SCHEDULE).Name
-            MasterfileCommands.SendLookupCommand(MasterfileCommands.ServerApps.QQCC, MasterfileCommands.ServerModules.QCC, MasterfileCommands.ServerTasks.XDS, "05", "01", "00", key,
-                              module_level, section_name, _resultDT, AddressOf ProcessGetScheduleRecords)
+            ' Nothing when the request failed.
+            If Not MasterfileCommands.SendLookupCommand(MasterfileCommands.ServerApps.QQCC, MasterfileCommands.ServerModules.QCC, MasterfileCommands.ServerTasks.XDS, "05", "01", "00", key,
+                              module_level, section_name, _resultDT, AddressOf ProcessGetScheduleRecords) Then Return Nothing
 
             Return _resultDT
         End Function

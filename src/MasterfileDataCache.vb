@@ -125,8 +125,8 @@ Partial Public NotInheritable Class MasterfileDataCache
 
                                 File.Delete(tFileName)
                             End If
-                            'Exit out since all masterfiles should have been cleared
-                            Exit For
+                            'Go on to the next cache, so every out-of-date masterfile is cleared
+                            Continue For
                         End If
                     Catch ex As Exception
                     End Try
@@ -169,7 +169,8 @@ Partial Public NotInheritable Class MasterfileDataCache
         Dim fields As Reflection.FieldInfo() = tObjType.GetFields()
 
         Dim tDT As New DataTable(obj.GetType.Name)
-        Dim tRecValues(fields.Length - 1) As Object
+        ' The record's values follow the seven combo columns.
+        Dim tRecValues(fields.Length + 6) As Object
         '*****************ALL DATATABLES NEED THESE FIELDS FIRST**********
         tDT.Columns.Add(STR_ComboCode, System.Type.GetType("System.String"))
         tDT.Columns.Add(STR_ComboName, System.Type.GetType("System.String"))
@@ -179,7 +180,7 @@ Partial Public NotInheritable Class MasterfileDataCache
         tDT.Columns.Add(STR_GetAllYear, System.Type.GetType("System.String"))
         tDT.Columns.Add(STR_DllRecord, System.Type.GetType("System.String"))
         If fields IsNot Nothing Then
-            Dim tCounter As Integer = 0
+            Dim tCounter As Integer = 7
             For Each member As FieldInfo In fields
 
                 If member.Name <> "Tag" _
@@ -192,6 +193,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                     tCounter += 1
                 End If
             Next
+            ReDim Preserve tRecValues(tCounter - 1)
             tDT.Rows.Add(tRecValues)
         End If
         Return tDT

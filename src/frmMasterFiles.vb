@@ -415,8 +415,8 @@ Public Class frmMasterFiles
 
         End Try
 
-        ' Reached only when the outer Try catches an exception.
-        Return True
+        ' Reached only when the outer Try catches an exception: the cache was not cleared.
+        Return False
     End Function
     Private Sub btnCode_Click(sender As System.Object, e As System.EventArgs) Handles btnCode.Click
 

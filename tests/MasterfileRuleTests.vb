@@ -65,4 +65,55 @@ Public Class MasterfileRuleTests
             Assert.Equal(2, MDC.PERPAY_M_PAY_TYPE_CACHE.GetAllInCache().Tables("AllRecords").Rows.Count)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub RefreshClearsEveryCacheWhoseStampChanged()
+        Using MasterfileTests.Client()
+            MDC.ClearAllRecords()
+            MDC.PERPAY_M_JOB_CODE_CACHE.GetAll()
+            MDC.PERPAY_M_PAY_TYPE_CACHE.GetAll()
+            For Each f In {"PERPAY.M_JOB_CODE.txt", "PERPAY.M_PAY_TYPE.txt"}
+                Dim data = IO.Path.Combine(StandIn.DataFolder, "masterfiles", f)
+                IO.File.SetLastWriteTime(data, IO.File.GetLastWriteTime(data).AddSeconds(1))
+            Next
+            MDC.RefreshCache()
+            Assert.Equal(0, New MDC.PERPAY_M_JOB_CODE_CACHE().TableCount)
+            Assert.Equal(0, New MDC.PERPAY_M_PAY_TYPE_CACHE().TableCount)
+        End Using
+    End Sub
+
+    ''' <summary>No MF01 socket, then a refused one: each lookup ends, keeps no table, and the next one asks the server again.</summary>
+    <Fact>
+    Public Sub ALookupWithoutTheServerEndsAndTheNextOneAsksAgain()
+        Using MasterfileTests.Client()
+            MDC.PERPAY_M_JOB_CODE_CACHE.ClearMasterfiles()
+            MDC.GLDSYS_DISTRICT_CACHE.ClearMasterfiles()
+            Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static
+            CType(GetType(MasterfileCommands).GetField("_MF01Proxy", flags).GetValue(Nothing), LorroZo.Sockets.QSSTCPClientProxy)?.Disconnect()
+            Assert.True(Threading.SpinWait.SpinUntil(Function() Not MasterfileCommands.IsConnected, 10000))
+            Dim info = CType(GetType(MasterfileCommands).Assembly.GetType("LorroZo.WCFServices.Services.SocketManager").GetProperty("GlobalSocketInfo").GetValue(Nothing), IAttachService.GlobalSocketInfo)
+            Dim servers = info.ServerInfoTable
+            Try
+                info.ServerInfoTable = {}
+                Dim noSocket = Threading.Tasks.Task.Run(Function() MDC.PERPAY_M_JOB_CODE_CACHE.GetAllForDistrict("39"))
+                Assert.True(noSocket.Wait(20000))
+                Assert.Null(noSocket.Result)
+                info.ServerInfoTable = {New IAttachService.ServerInfo(IAttachService.ServerType.Linux, IAttachService.ServerNames.MF01, "127.0.0.1", CStr(StandIn.FreePort()))}
+                Dim refused = Threading.Tasks.Task.Run(Function() MDC.GLDSYS_DISTRICT_CACHE.GetAllForYear("08"))
+                Assert.True(refused.Wait(20000))
+                Assert.Null(refused.Result)
+            Finally
+                info.ServerInfoTable = servers
+            End Try
+            Assert.Equal(2, MDC.PERPAY_M_JOB_CODE_CACHE.GetAllForDistrict("39").Rows.Count)
+            Assert.Equal(2, MDC.GLDSYS_DISTRICT_CACHE.GetAllForYear("08").Rows.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheExactTableHoldsTheRecordsValuesInTheirOwnColumns()
+        Dim exact = GetType(MDC).GetMethod("GetStructureAsDataTableExact", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Dim row = CType(exact.Invoke(Nothing, {New LorroZo.Databases.PERPAY.M_JOB_CODE("39000101TEACHER")}), DataTable).Rows(0)
+        Assert.Equal("39 000101 TEACHER", String.Join(" ", row("Dist"), row("Code"), row("Name")))
+    End Sub
 End Class
