@@ -121,11 +121,15 @@ Public Class AttachService
 
             Static verifier As Boolean = False
 
-            _messageQueue.Enqueue(msg)
+            ' The queue's lock makes the push and the worker's last look at the queue one step each,
+            ' so a message pushed while the worker stops starts a new one.
+            SyncLock _messageQueue
+                _messageQueue.Enqueue(msg)
 
-            If (Not (_processorOn)) Then
-                StartProcessingMessages()
-            End If
+                If (Not (_processorOn)) Then
+                    StartProcessingMessages()
+                End If
+            End SyncLock
         Catch ex As Exception
 
         End Try
@@ -149,19 +153,27 @@ Public Class AttachService
                 Thread.Sleep(st)
 
                 While (_messageQueue.Count > 0)
-                    msg = _messageQueue.Dequeue()
+                    SyncLock _messageQueue
+                        msg = _messageQueue.Dequeue()
+                    End SyncLock
 
-                    logList.Add(msg)
+                    SyncLock _logListLock
+                        logList.Add(msg)
+                    End SyncLock
 
                     modGlobal.AddToLog(msg)
 
                     Broadcaster.onLogCorrespondence(AttachService.STR_SERVICE, msg)
                 End While
 
-                _processorOn = False
+                SyncLock _messageQueue
+                    _processorOn = (_messageQueue.Count > 0)
+                End SyncLock
             End While
 
         Catch ex As Exception
+            ' A worker that ends here is no longer running: the next push starts another.
+            _processorOn = False
 
         End Try
 
@@ -226,15 +238,17 @@ Public Class AttachService
     ''' <param name="appToken"></param>
     ''' <param name="packet"></param>
     Public Sub TriggerSocketcallback(appToken As String, packet As String) Implements IAttachService.TriggerSocketcallback
-        If (CallbackChannels.ContainsKey(appToken) = False) Then
-            If (CallbackChannels.Count > 0) Then
-                For Each key1 As KeyValuePair(Of String, IAttachService.IClientMessageCallback) In CallbackChannels
-                    key1.Value.SendMessageToClient(packet)
-                Next
+        SyncLock _channelLock
+            If (CallbackChannels.ContainsKey(appToken) = False) Then
+                If (CallbackChannels.Count > 0) Then
+                    For Each key1 As KeyValuePair(Of String, IAttachService.IClientMessageCallback) In CallbackChannels
+                        key1.Value.SendMessageToClient(packet)
+                    Next
+                End If
+            Else
+                CallbackChannels.Item(appToken).SocketDataReceived(appToken, packet)
             End If
-        Else
-            CallbackChannels.Item(appToken).SocketConnected(appToken, packet)
-        End If
+        End SyncLock
 
         ThreadSafeLogCorrespondence(appToken, "Datapacket received")
     End Sub
@@ -246,22 +260,27 @@ Public Class AttachService
         Dim logmsg As String = String.Empty
         Dim g As Guid
 
-        If (CallbackChannels.ContainsKey(appToken) = False) Then
-            Dim channel As IAttachService.IClientMessageCallback = OperationContext.Current.GetCallbackChannel(Of IAttachService.IClientMessageCallback)()
+        SyncLock _channelLock
+            If (CallbackChannels.ContainsKey(appToken) = False) Then
+                Dim channel As IAttachService.IClientMessageCallback = OperationContext.Current.GetCallbackChannel(Of IAttachService.IClientMessageCallback)()
 
-            If (Guid.TryParse(appToken, g)) Then
-                If (activeClients.ContainsKey(g)) Then
-                    appName = activeClients.Item(g)
-                    logmsg = appName & " -  subscribed on callback channel"
+                If (Guid.TryParse(appToken, g)) Then
+                    SyncLock _clientListLock
+                        If (activeClients.ContainsKey(g)) Then appName = activeClients.Item(g)
+                    End SyncLock
 
-                    channel.SendMessageToClient("Hi " & appName & "!")
+                    If (Not (String.IsNullOrEmpty(appName))) Then
+                        logmsg = appName & " -  subscribed on callback channel"
 
+                        channel.SendMessageToClient("Hi " & appName & "!")
+
+                    End If
                 End If
-            End If
 
-            ThreadSafeAddCallbackChannel(appToken, channel)
-            ThreadSafeLogCorrespondence(appToken, logmsg)
-        End If
+                ThreadSafeAddCallbackChannel(appToken, channel)
+                ThreadSafeLogCorrespondence(appToken, logmsg)
+            End If
+        End SyncLock
     End Sub
 
     Public Sub TestPing(appToken As String) Implements IAttachService.TestPing
@@ -285,10 +304,12 @@ Public Class AttachService
 
         Try
             If (IsValidToken(appToken)) Then
-                arr1 = logList.ToArray()
+                SyncLock _logListLock
+                    arr1 = logList.ToArray()
+                End SyncLock
                 arr2 = GetMessagesForApp(appToken)
 
-                Dim total As Integer = logList.Count
+                Dim total As Integer = arr1.Length
                 Dim subtotal As Integer = 0
 
                 If (Not (arr2 Is Nothing)) Then
@@ -396,15 +417,17 @@ Public Class AttachService
         Dim s As String() = Nothing
 
         Try
-            If (activeClients.Count > 0) Then
-                Dim lst As New List(Of String)
+            SyncLock _clientListLock
+                If (activeClients.Count > 0) Then
+                    Dim lst As New List(Of String)
 
-                For Each pair As KeyValuePair(Of System.Guid, String) In activeClients
-                    lst.Add(pair.Key.ToString)
-                Next
+                    For Each pair As KeyValuePair(Of System.Guid, String) In activeClients
+                        lst.Add(pair.Key.ToString)
+                    Next
 
-                s = lst.ToArray()
-            End If
+                    s = lst.ToArray()
+                End If
+            End SyncLock
 
         Catch ex As Exception
 
@@ -949,17 +972,25 @@ Public Class AttachService
 
             Dim refKey As String = String.Concat(appToken, ".", server, ".", port)
 
-            If (AppTokenSocketHandleMap.ContainsKey(refKey)) Then
-                Exit Sub
-            End If
+            ' The map is shared with unsubscribing and socket events, which take _unsubscribeLock.
+            SyncLock _unsubscribeLock
+                If (AppTokenSocketHandleMap.ContainsKey(refKey)) Then
+                    Exit Sub
+                End If
+            End SyncLock
 
             ThreadSafeLogCorrespondence(appToken, "Called CreateSocket(). RefKey: " & refKey)
 
             Dim proxy As QSSTCPClientProxy = Nothing
-            AppTokenSocketHandleMap.Add(refKey, proxy)
+            SyncLock _unsubscribeLock
+                AppTokenSocketHandleMap.Add(refKey, proxy)
+            End SyncLock
 
             proxy = SocketManager.CreateSocket(server, port, callback, True, True, msg)
-            AppTokenSocketHandleMap.Item(refKey) = proxy
+            ' A socket that did not connect leaves no entry, so a later request tries again.
+            SyncLock _unsubscribeLock
+                If (proxy IsNot Nothing AndAlso proxy.Connected) Then AppTokenSocketHandleMap.Item(refKey) = proxy Else AppTokenSocketHandleMap.Remove(refKey)
+            End SyncLock
         Catch ex As Exception
 
         Finally
@@ -971,6 +1002,7 @@ Public Class AttachService
 
     Private Shared Sub ThreadSafeCreateSocket(serverType As IAttachService.ServerType, serverName As IAttachService.ServerNames, callback As SocketManager.GlobalSocketCallbackRecepient, appToken As String, Optional msg As String = "")
         Dim locked As Boolean = False
+        Dim refKey As String = String.Empty
 
         Try
             Monitor.Enter(_createSocketLock, locked)
@@ -980,21 +1012,32 @@ Public Class AttachService
             If (serverInfo.HasValue) Then
                 Dim server As String = serverInfo.Value.ServerIP
                 Dim port As String = serverInfo.Value.ServerPort
-                Dim refKey As String = appToken & "." & server & "." & port
+                refKey = appToken & "." & server & "." & port
 
-                If (AppTokenSocketHandleMap.ContainsKey(refKey)) Then
-                    Exit Sub
-                End If
+                SyncLock _unsubscribeLock
+                    If (AppTokenSocketHandleMap.ContainsKey(refKey)) Then
+                        Exit Sub
+                    End If
+                End SyncLock
 
                 ThreadSafeLogCorrespondence(appToken, "Called CreateSocket(). RefKey: " & refKey)
 
                 Dim proxy As QSSTCPClientProxy = Nothing
-                AppTokenSocketHandleMap.Add(refKey, proxy)
+                SyncLock _unsubscribeLock
+                    AppTokenSocketHandleMap.Add(refKey, proxy)
+                End SyncLock
 
                 proxy = SocketManager.CreateSocket(server, Convert.ToInt32(port), callback, False, False, msg)
-                AppTokenSocketHandleMap.Item(refKey) = proxy
+                ' A socket that did not connect leaves no entry, so a later request tries again.
+                SyncLock _unsubscribeLock
+                    If (proxy IsNot Nothing AndAlso proxy.Connected) Then AppTokenSocketHandleMap.Item(refKey) = proxy Else AppTokenSocketHandleMap.Remove(refKey)
+                End SyncLock
             End If
         Catch ex As Exception
+            ' Drops the empty entry added for a socket whose creation threw.
+            SyncLock _unsubscribeLock
+                AppTokenSocketHandleMap.Remove(refKey)
+            End SyncLock
 
         Finally
             If (locked) Then
@@ -1026,7 +1069,7 @@ Public Class AttachService
         Dim appToken As String = String.Empty
 
         Try
-            Monitor.Enter(_clientLogLock, locked)
+            Monitor.Enter(_clientListLock, locked)
 
             If (String.IsNullOrWhiteSpace(appName)) Then
                 Return String.Empty
@@ -1059,7 +1102,7 @@ Public Class AttachService
 
         Finally
             If (locked) Then
-                Monitor.Exit(_clientLogLock)
+                Monitor.Exit(_clientListLock)
             End If
 
             If (Not (String.IsNullOrWhiteSpace(appToken))) Then
@@ -1090,9 +1133,11 @@ Public Class AttachService
             Else
                 Dim g As Guid
 
-                If (Guid.TryParse(senderName, g) AndAlso activeClients.ContainsKey(g)) Then
-                    logEntry = activeClients.Item(g) & " - " & info
-                End If
+                SyncLock _clientListLock
+                    If (Guid.TryParse(senderName, g) AndAlso activeClients.ContainsKey(g)) Then
+                        logEntry = activeClients.Item(g) & " - " & info
+                    End If
+                End SyncLock
             End If
 
             If (Not (String.IsNullOrWhiteSpace(logEntry))) Then
@@ -1182,7 +1227,9 @@ Public Class AttachService
 
             Monitor.Enter(_disconnectLock, locked)
 
-            activeClients.Remove(AppTokenToGUID(appToken))
+            SyncLock _clientListLock
+                activeClients.Remove(AppTokenToGUID(appToken))
+            End SyncLock
 
             Broadcaster.onClientLeft(STR_SERVICE, EventArgs.Empty, appName)
             ThreadSafeLogCorrespondence(STR_SERVICE, appName & " logged off")
@@ -1216,9 +1263,11 @@ Public Class AttachService
                 keysToRemove.ForEach(Sub(socketKey) AppTokenSocketHandleMap.Remove(socketKey))
             End If
 
-            If (CallbackChannels.ContainsKey(appToken)) Then
-                CallbackChannels.Remove(appToken)
-            End If
+            SyncLock _channelLock
+                If (CallbackChannels.ContainsKey(appToken)) Then
+                    CallbackChannels.Remove(appToken)
+                End If
+            End SyncLock
         End SyncLock
     End Sub
 
@@ -1227,9 +1276,11 @@ Public Class AttachService
 
         Dim appName As String
 
-        SyncLock _callbackLock
+        SyncLock _channelLock
             If (CallbackChannels.ContainsKey(appToken) = False) Then
-                If (CallbackChannels.Count > 0) Then
+                ' Only a message that is for no client (the service's own) goes to every client; one
+                ' for a client that has not subscribed goes to nobody.
+                If (CallbackChannels.Count > 0 AndAlso Not IsValidToken(appToken)) Then
                     For Each pair As KeyValuePair(Of String, IAttachService.IClientMessageCallback) In CallbackChannels
                         pair.Value.SendMessageToClient(msg)
                     Next
@@ -1249,12 +1300,14 @@ Public Class AttachService
 
         On Error Resume Next
 
-        For Each pair As KeyValuePair(Of String, QSSTCPClientProxy) In AppTokenSocketHandleMap
-            If (pair.Key.Contains(socketKey)) Then
-                GetAppTokenFromSocketKey = pair.Key.Substring(0, pair.Key.IndexOf("."))
-                Exit For
-            End If
-        Next
+        SyncLock _unsubscribeLock
+            For Each pair As KeyValuePair(Of String, QSSTCPClientProxy) In AppTokenSocketHandleMap
+                If (pair.Key.Contains(socketKey)) Then
+                    GetAppTokenFromSocketKey = pair.Key.Substring(0, pair.Key.IndexOf("."))
+                    Exit For
+                End If
+            Next
+        End SyncLock
     End Function
 
     Private Shared Function GetAppNameFromTokenInt(AppToken As String) As String
@@ -1263,11 +1316,13 @@ Public Class AttachService
         Try
             Dim g As Guid = AppTokenToGUID(AppToken)
 
-            If (activeClients.ContainsKey(g)) Then
-                ret = activeClients.Item(g)
-            Else
-                ret = AppToken
-            End If
+            SyncLock _clientListLock
+                If (activeClients.ContainsKey(g)) Then
+                    ret = activeClients.Item(g)
+                Else
+                    ret = AppToken
+                End If
+            End SyncLock
         Catch ex As Exception
 
         End Try
@@ -1279,7 +1334,9 @@ Public Class AttachService
         Dim ret As Boolean = False
 
         Try
-            ret = activeClients.ContainsKey(AppTokenToGUID(appToken))
+            SyncLock _clientListLock
+                ret = activeClients.ContainsKey(AppTokenToGUID(appToken))
+            End SyncLock
         Catch ex As Exception
 
         End Try
@@ -1304,15 +1361,17 @@ Public Class AttachService
         Dim s As String() = Nothing
 
         Try
-            If (activeClients.Count > 0) Then
-                Dim lst As New List(Of String)
+            SyncLock _clientListLock
+                If (activeClients.Count > 0) Then
+                    Dim lst As New List(Of String)
 
-                For Each pair As KeyValuePair(Of System.Guid, String) In activeClients
-                    lst.Add(pair.Key.ToString)
-                Next
+                    For Each pair As KeyValuePair(Of System.Guid, String) In activeClients
+                        lst.Add(pair.Key.ToString)
+                    Next
 
-                s = lst.ToArray()
-            End If
+                    s = lst.ToArray()
+                End If
+            End SyncLock
 
         Catch ex As Exception
 
@@ -1325,15 +1384,17 @@ Public Class AttachService
         Dim s As String() = Nothing
 
         Try
-            If (activeClients.Count > 0) Then
-                Dim lst As New List(Of String)
+            SyncLock _clientListLock
+                If (activeClients.Count > 0) Then
+                    Dim lst As New List(Of String)
 
-                For Each pair As KeyValuePair(Of System.Guid, String) In activeClients
-                    lst.Add(pair.Value.ToString)
-                Next
+                    For Each pair As KeyValuePair(Of System.Guid, String) In activeClients
+                        lst.Add(pair.Value.ToString)
+                    Next
 
-                s = lst.ToArray()
-            End If
+                    s = lst.ToArray()
+                End If
+            End SyncLock
 
         Catch ex As Exception
 
@@ -1349,32 +1410,36 @@ Public Class AttachService
     Private Sub GlobalSocketCallbackSink_ClientConnected(sender As QSSTCPClientProxy, socketKeys As GlobalObjects.TCPSocketKeys) Handles SocketCallbackSink.ClientConnected
         Dim appToken As String = GetAppTokenFromSocketKey(sender.ServerPortHandleKey)
 
-        If (CallbackChannels.ContainsKey(appToken) = False) Then
-            If (CallbackChannels.Count > 0) Then
-                For Each pair As KeyValuePair(Of String, IAttachService.IClientMessageCallback) In CallbackChannels
-                    pair.Value.SocketConnected(appToken, sender.Handle)
-                Next
-            End If
-        Else
-            CallbackChannels.Item(appToken).SocketConnected(appToken, sender.Handle)
+        SyncLock _channelLock
+            If (CallbackChannels.ContainsKey(appToken) = False) Then
+                If (CallbackChannels.Count > 0) Then
+                    For Each pair As KeyValuePair(Of String, IAttachService.IClientMessageCallback) In CallbackChannels
+                        pair.Value.SocketConnected(appToken, sender.Handle)
+                    Next
+                End If
+            Else
+                CallbackChannels.Item(appToken).SocketConnected(appToken, sender.Handle)
 
-            Dim logmsg As String = "Socket Created. Handle: " & sender.Handle & "<" & socketKeys.ToString() & ">"
-            ThreadSafeLogCorrespondence(appToken, logmsg)
-        End If
+                Dim logmsg As String = "Socket Created. Handle: " & sender.Handle & "<" & socketKeys.ToString() & ">"
+                ThreadSafeLogCorrespondence(appToken, logmsg)
+            End If
+        End SyncLock
     End Sub
 
     Private Sub GlobalSocketCallbackSink_DataReceived(sender As QSSTCPClientProxy, msg As TELTANORCommandPacket) Handles SocketCallbackSink.DataReceived
         Dim appToken As String = GetAppTokenFromSocketKey(sender.ServerPortHandleKey)
 
-        If (CallbackChannels.ContainsKey(appToken) = False) Then
-            If (CallbackChannels.Count > 0) Then
-                For Each pair As KeyValuePair(Of String, IAttachService.IClientMessageCallback) In CallbackChannels
-                    pair.Value.SocketDataReceived(sender.Handle, msg.ToString())
-                Next
+        SyncLock _channelLock
+            If (CallbackChannels.ContainsKey(appToken) = False) Then
+                If (CallbackChannels.Count > 0) Then
+                    For Each pair As KeyValuePair(Of String, IAttachService.IClientMessageCallback) In CallbackChannels
+                        pair.Value.SocketDataReceived(sender.Handle, msg.ToString())
+                    Next
+                End If
+            Else
+                CallbackChannels.Item(appToken).SocketDataReceived(sender.Handle, msg.ToString())
             End If
-        Else
-            CallbackChannels.Item(appToken).SocketDataReceived(sender.Handle, msg.ToString())
-        End If
+        End SyncLock
     End Sub
 
 #End Region

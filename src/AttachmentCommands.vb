@@ -53,8 +53,9 @@ Public Class AttachmentCommands
 
     Friend Shared Sub InitMF01Socket()
         Try
-            ' IsConnecting is cleared only by the connected, disconnected and socket error
-            ' callbacks, so a second connect or disconnect is ignored while one is pending.
+            ' IsConnecting is cleared by the connected, disconnected and socket error callbacks, or
+            ' below when no socket could be made, so a second connect or disconnect is ignored
+            ' while one is pending.
             If IsConnecting Then Exit Sub
 
             ' A new proxy is created only when there is none or the current one reports it is not
@@ -64,9 +65,11 @@ Public Class AttachmentCommands
 
                 LogCorrespondence("Service", "Sending connect request: " & [Enum].GetName(GetType(IAttachService.ServerType), SERVER_TYPE) & "/" & [Enum].GetName(GetType(IAttachService.ServerNames), SERVER_NAME))
                 _MF01Proxy = SocketManager.CreateSocket(SERVER_TYPE, SERVER_NAME, _MF01CB, "")
+                ' No callback comes for a socket that was never made.
+                If _MF01Proxy Is Nothing Then IsConnecting = False
             End If
         Catch ex As Exception
-
+            IsConnecting = False
         End Try
     End Sub
 
@@ -89,9 +92,9 @@ Public Class AttachmentCommands
 
     Friend Shared Function SendLookupCommand(ByVal taskAPP As ServerApps, ByVal taskMODULE As ServerModules, ByVal taskTASK As ServerTasks, ByVal CMD As String, ByVal OPT As String, ByVal STATUS As String, ByVal MSG As String, ByVal holdAttachLookupData As AttachmentObjects.AttachmentLookupData) As AttachmentObjects.AttachmentLookupData
         Try
-            ' IsSocketBusy is the single gate for all six commands. Only the reply handler (end,
-            ' error or unknown status) and the disconnect and socket error callbacks clear it.
-            ' DoEvents keeps the form responsive while waiting.
+            ' IsSocketBusy is the single gate for all six commands. The reply handler (end, error
+            ' or unknown status), the disconnect and socket error callbacks, and a request that
+            ' could not be sent clear it. DoEvents keeps the form responsive while waiting.
             Do While IsSocketBusy
                 Application.DoEvents()
             Loop
@@ -99,13 +102,14 @@ Public Class AttachmentCommands
             ' Set before storing the hold object, so another command started from within DoEvents
             ' waits instead of replacing the shared field that the reply handler writes into.
             IsSocketBusy = True
-            ' The reply handler fills _holdAttachLookupData, and this field is what is returned.
+            ' The reply handler fills _holdAttachLookupData, the caller's object that is returned.
             _holdAttachLookupData = holdAttachLookupData
 
             If Not IsConnected Then
                 InitMF01Socket()
-                ' Waits until the ClientConnected callback sets IsConnected to True.
-                Do While Not IsConnected
+                ' Waits until the ClientConnected callback sets IsConnected to True, or a failed
+                ' connect (socket error, disconnect or no socket) clears IsConnecting.
+                Do While Not IsConnected AndAlso IsConnecting
                     Application.DoEvents()
                 Loop
             End If
@@ -125,7 +129,8 @@ Public Class AttachmentCommands
 
             _MF01Proxy.SendToServer(request)
         Catch ex As Exception
-
+            ' No reply comes for a request that was not sent.
+            IsSocketBusy = False
         End Try
 
         ' Waits for the reply set to finish. If the socket disconnects or errors, the flag is also
@@ -137,7 +142,7 @@ Public Class AttachmentCommands
         ' Listening is stopped after every completed request.
         _MF01Proxy.StopListening()
 
-        Return _holdAttachLookupData
+        Return holdAttachLookupData
     End Function
 
     Friend Shared Function RetrieveFileCommand(ByVal taskAPP As ServerApps, ByVal taskMODULE As ServerModules, ByVal taskTASK As ServerTasks, ByVal CMD As String, ByVal OPT As String, ByVal STATUS As String, ByVal holdAttachRetrieveFileData As AttachmentObjects.AttachmentsRetrieveFileData) As AttachmentObjects.AttachmentsRetrieveFileData
@@ -158,7 +163,7 @@ Public Class AttachmentCommands
 
             If Not IsConnected Then
                 InitMF01Socket()
-                Do While Not IsConnected
+                Do While Not IsConnected AndAlso IsConnecting
                     Application.DoEvents()
                 Loop
             End If
@@ -177,7 +182,7 @@ Public Class AttachmentCommands
 
             _MF01Proxy.SendToServer(request)
         Catch ex As Exception
-
+            IsSocketBusy = False
         End Try
 
         Do While IsSocketBusy
@@ -190,14 +195,14 @@ Public Class AttachmentCommands
             ' The last record is trimmed of trailing spaces only for these four file types; other
             ' types keep it exactly as received. If HoldRecords is empty, index -1 throws and the
             ' Catch leaves the data unchanged.
-            If _holdAttachRetrieveFileData.HoldFileType = "DOC" Or _holdAttachRetrieveFileData.HoldFileType = "DOCX" Or _holdAttachRetrieveFileData.HoldFileType = "XLS" Or _holdAttachRetrieveFileData.HoldFileType = "XLSX" Then
-                _holdAttachRetrieveFileData.HoldRecords(_holdAttachRetrieveFileData.HoldRecords.Length - 1) = _holdAttachRetrieveFileData.HoldRecords(_holdAttachRetrieveFileData.HoldRecords.Length - 1).TrimEnd(" "c)
+            If holdAttachRetrieveFileData.HoldFileType = "DOC" Or holdAttachRetrieveFileData.HoldFileType = "DOCX" Or holdAttachRetrieveFileData.HoldFileType = "XLS" Or holdAttachRetrieveFileData.HoldFileType = "XLSX" Then
+                holdAttachRetrieveFileData.HoldRecords(holdAttachRetrieveFileData.HoldRecords.Length - 1) = holdAttachRetrieveFileData.HoldRecords(holdAttachRetrieveFileData.HoldRecords.Length - 1).TrimEnd(" "c)
             End If
         Catch ex As Exception
 
         End Try
 
-        Return _holdAttachRetrieveFileData
+        Return holdAttachRetrieveFileData
 
     End Function
 
@@ -215,7 +220,7 @@ Public Class AttachmentCommands
 
             If Not IsConnected Then
                 InitMF01Socket()
-                Do While Not IsConnected
+                Do While Not IsConnected AndAlso IsConnecting
                     Application.DoEvents()
                 Loop
             End If
@@ -233,7 +238,7 @@ Public Class AttachmentCommands
 
             _MF01Proxy.SendToServer(request)
         Catch ex As Exception
-
+            IsSocketBusy = False
         End Try
 
         Do While IsSocketBusy
@@ -242,7 +247,7 @@ Public Class AttachmentCommands
 
         _MF01Proxy.StopListening()
 
-        Return _holdUploadFileData
+        Return holdUploadFileData
 
     End Function
 
@@ -257,7 +262,7 @@ Public Class AttachmentCommands
 
             If Not IsConnected Then
                 InitMF01Socket()
-                Do While Not IsConnected
+                Do While Not IsConnected AndAlso IsConnecting
                     Application.DoEvents()
                 Loop
             End If
@@ -275,7 +280,7 @@ Public Class AttachmentCommands
 
             _MF01Proxy.SendToServer(request)
         Catch ex As Exception
-
+            IsSocketBusy = False
         End Try
 
         Do While IsSocketBusy
@@ -284,7 +289,7 @@ Public Class AttachmentCommands
 
         _MF01Proxy.StopListening()
 
-        Return _holdDeleteFileData
+        Return holdDeleteFileData
 
     End Function
 
@@ -299,7 +304,7 @@ Public Class AttachmentCommands
 
             If Not IsConnected Then
                 InitMF01Socket()
-                Do While Not IsConnected
+                Do While Not IsConnected AndAlso IsConnecting
                     Application.DoEvents()
                 Loop
             End If
@@ -317,7 +322,7 @@ Public Class AttachmentCommands
 
             _MF01Proxy.SendToServer(request)
         Catch ex As Exception
-
+            IsSocketBusy = False
         End Try
 
         Do While IsSocketBusy
@@ -326,7 +331,7 @@ Public Class AttachmentCommands
 
         _MF01Proxy.StopListening()
 
-        Return _holdUpdateURLData
+        Return holdUpdateURLData
 
     End Function
 
@@ -341,7 +346,7 @@ Public Class AttachmentCommands
 
             If Not IsConnected Then
                 InitMF01Socket()
-                Do While Not IsConnected
+                Do While Not IsConnected AndAlso IsConnecting
                     Application.DoEvents()
                 Loop
             End If
@@ -359,7 +364,7 @@ Public Class AttachmentCommands
 
             _MF01Proxy.SendToServer(request)
         Catch ex As Exception
-
+            IsSocketBusy = False
         End Try
 
         Do While IsSocketBusy
@@ -368,7 +373,7 @@ Public Class AttachmentCommands
 
         _MF01Proxy.StopListening()
 
-        Return _holdUpdateDescData
+        Return holdUpdateDescData
 
     End Function
 

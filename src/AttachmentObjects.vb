@@ -476,7 +476,7 @@ Public Class AttachmentObjects
         End Property
         '
         <DataMember()>
-        Public ReadOnly Property ReqAttachmentComment() As String()
+        Public Property ReqAttachmentComment() As String()
             Get
                 ' Two elements are returned only when the second half has text; otherwise a
                 ' new one-element array holding the first half is returned. In the two-element
@@ -489,10 +489,15 @@ Public Class AttachmentObjects
                     ReqAttachmentComment = New String() {_ReqAttachmentComment(0)}
                 End If
             End Get
+            Private Set(value As String())
+                ' Used when the object is received, which skips the constructor: keeps two halves.
+                _ReqAttachmentComment = New String() {"", ""}
+                If value IsNot Nothing Then Array.Copy(value, _ReqAttachmentComment, Math.Min(value.Length, 2))
+            End Set
         End Property
         '
         <DataMember()>
-        Public ReadOnly Property POAttachmentComment() As String()
+        Public Property POAttachmentComment() As String()
             Get
                 ' This follows the same rule as ReqAttachmentComment, including handing back
                 ' the private array when both halves are present.
@@ -503,6 +508,10 @@ Public Class AttachmentObjects
                     POAttachmentComment = New String() {_POAttachmentComment(0)}
                 End If
             End Get
+            Private Set(value As String())
+                _POAttachmentComment = New String() {"", ""}
+                If value IsNot Nothing Then Array.Copy(value, _POAttachmentComment, Math.Min(value.Length, 2))
+            End Set
         End Property
         '
         Public Sub New()
@@ -759,13 +768,10 @@ Public Class AttachmentObjects
 
         Public Function PercentComplete(pRecCount As Integer) As Integer
             Dim aAns As Integer
-            ' Adding 0.5 before CInt, which rounds on its own, pushes results up. For example,
-            ' 3 of 8 records gives 37.5 + 0.5 = 38, and 1 of 3 gives 33.3 + 0.5 = 33.8,
-            ' returned as 34. A count above HoldEstimate returns more than 100. With
-            ' HoldEstimate at 0 the quotient is infinite or NaN, and CInt throws
-            ' OverflowException, which nothing here catches. A header with a nonzero estimate
-            ' must therefore be read first.
-            aAns = CInt((CDbl(pRecCount) / CDbl(_HoldEstimate)) * 100 + 0.5)
+            ' CInt rounds to the nearest whole percent, so 1 of 3 gives 33. A count above
+            ' HoldEstimate returns more than 100. A zero estimate (blank or not read yet) gives 0.
+            If _HoldEstimate = 0 Then Return 0
+            aAns = CInt((CDbl(pRecCount) / CDbl(_HoldEstimate)) * 100)
             Return aAns
         End Function
 
@@ -795,9 +801,8 @@ Public Class AttachmentObjects
             Try
                 'Get File Type
                 HoldFileType = Mid(pData, 1, 4).Trim()
-                ' PDFX is reported as PDF, and the stored value keeps a trailing space to stay
-                ' four characters wide.
-                If HoldFileType = "PDFX" Then HoldFileType = "PDF "
+                ' PDFX is reported as PDF.
+                If HoldFileType = "PDFX" Then HoldFileType = "PDF"
                 holdDocIDCode = Mid(pData, 5, 9).Trim()
                 'Get Size of File
                 Try
@@ -1050,10 +1055,10 @@ Public Class AttachmentObjects
             Dim position As Integer = 1
             Dim hSub As Integer = -1
             Dim l As Integer = Len(FileData)
-            Do While position < l
+            Do While position <= l
                 hSub += 1
                 ReDim Preserve hArray(hSub)
-                If position + 128 < l Then
+                If position + 128 <= l Then
                     hArray(hSub) = Mid(FileData, position, 128)
                     position += 128
                 Else

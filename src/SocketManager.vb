@@ -81,6 +81,7 @@ Friend Class SocketManager
     ' Shared members
     Private Shared _socketsDictionary As Dictionary(Of QSSTCPClientProxy, TCPSocketInfo) = New Dictionary(Of QSSTCPClientProxy, TCPSocketInfo)
     Private Shared _busy As Boolean = False
+    Private Shared _busyThread As Integer
     Private Shared _connecting As Boolean = False
     Private Shared _keysInfo As GlobalObjects.TCPSocketKeys = Nothing
 #End Region
@@ -130,11 +131,13 @@ Friend Class SocketManager
     End Function
     Shared Function CreateSocket(serverIP As String, serverPort As Integer, callback As ISocketCallbackRecepient, processSentinels As Boolean, processEncryptionKeys As Boolean, Optional msg As String = "") As QSSTCPClientProxy
         ' Waits for any other CreateSocket call to finish. One connect at a time keeps the shared
-        ' _connecting and _keysInfo tied to this socket.
+        ' _connecting and _keysInfo tied to this socket. A call from a UI event pumped by the wait
+        ' below, on the thread that is connecting, cannot wait for it, so it returns Nothing.
+        If _busy AndAlso _busyThread = System.Threading.Thread.CurrentThread.ManagedThreadId Then Return Nothing
         Do While _busy
             Application.DoEvents()
         Loop
-        _busy = True : CreateSocket = Nothing
+        _busy = True : _busyThread = System.Threading.Thread.CurrentThread.ManagedThreadId : CreateSocket = Nothing
         Try
             Dim tmpPacket As TELTANORCommandPacket = New TELTANORCommandPacket(Sockets.TELTANORDataPacketBase.TELTANORPacketTypes.Command, msg)
             Dim socketClient As New QSSTCPClient With {

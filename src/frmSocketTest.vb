@@ -93,11 +93,12 @@ Partial Public Class frmSocketTest
         ' connected does nothing.
         If _proxyMF01 Is Nothing OrElse Not _proxyMF01.Connected Then
             ' The button stays disabled until the ClientConnected or ClientDisconnected handler
-            ' sets it again.
+            ' sets it again, or until the connect below fails.
             UpdateButtonStatus(btnSend, "Connecting", False)
             LogCorrespondence("Service", "Sending connect request: " & [Enum].GetName(GetType(IAttachService.ServerType), sType) & "/" & [Enum].GetName(GetType(IAttachService.ServerNames), sName))
             Dim proxy = CreateSocket(sType, sName, _proxyCB1, msg)
             _proxyMF01 = proxy
+            If proxy Is Nothing OrElse Not proxy.Connected Then UpdateButtonStatus(btnSend, "Connect", True)
         End If
 
     End Sub
@@ -230,7 +231,7 @@ Partial Public Class frmSocketTest
     ''' pass the work to the UI thread.
     ''' </summary>
     Private Sub _proxyCB1_ClientConnected1(sender As QSSTCPClientProxy, socketKeys As GlobalObjects.TCPSocketKeys) Handles _proxyCB1.ClientConnected
-        pendingMsg = "Socket connected: " & socketKeys.ToString
+        Dim pendingMsg As String = "Socket connected: " & socketKeys.ToString
         LogCorrespondence("Service", pendingMsg)
         UpdateStatus1(pendingMsg)
         ' Connect stays disabled while connected. Only the disconnect handler turns it back on.
@@ -242,7 +243,7 @@ Partial Public Class frmSocketTest
 
     End Sub
     Private Sub _proxyCB1_ClientDisconnected1(sender As QSSTCPClientProxy, msg As String) Handles _proxyCB1.ClientDisconnected
-        pendingMsg = "Socket disconnected: " & msg
+        Dim pendingMsg As String = "Socket disconnected: " & msg
         LogCorrespondence("Service", pendingMsg)
         UpdateStatus1(pendingMsg)
         UpdateButtonStatus(btnSend, "Connect", True)
@@ -256,13 +257,13 @@ Partial Public Class frmSocketTest
     ''' </summary>
     Private Sub _proxyCB1_ClientSocketError1(sender As QSSTCPClientProxy, info As Exception) Handles _proxyCB1.ClientSocketError
         Dim msg = info.Message
-        pendingMsg = "Socket exception: " & msg
+        Dim pendingMsg As String = "Socket exception: " & msg
         LogCorrespondence("Service", "Socket interruption: " & msg.ToString)
         UpdateStatus1(pendingMsg)
     End Sub
     Private Sub _proxyCB1_ClientStatusUpdate1(sender As QSSTCPClientProxy, msg As String) Handles _proxyCB1.ClientStatusUpdate
 
-        pendingMsg = "Update from server: " & msg
+        Dim pendingMsg As String = "Update from server: " & msg
 
         ' The log gets the raw server text, while the list line carries the "Update from server"
         ' prefix.
@@ -273,13 +274,13 @@ Partial Public Class frmSocketTest
 
     Private Sub _proxyCB1_DataReceived1(sender As QSSTCPClientProxy, msg As TELTANORCommandPacket) Handles _proxyCB1.DataReceived
 
-        pendingMsg = "Packet from server: " & msg.ToString
+        Dim pendingMsg As String = "Packet from server: " & msg.ToString
         LogCorrespondence("Service", pendingMsg)
         UpdateStatus1(pendingMsg)
     End Sub
     Private Sub _proxyCB1_DataSent1(sender As QSSTCPClientProxy, msg As TELTANORCommandPacket) Handles _proxyCB1.DataSent
         LogCorrespondence("Service", "Packet to server: " & msg.ToString)
-        pendingMsg = "Packet To server: " & msg.ToString
+        Dim pendingMsg As String = "Packet To server: " & msg.ToString
         UpdateStatus1(pendingMsg)
 
     End Sub

@@ -255,7 +255,8 @@ Public Module modGlobal
             ' characters with RecordLen 10 gives 3 slots.
             For x = 0 To CInt(RecordBuffers(y).Length / RecordLen) - 1
 
-                ' A record whose first character is a space is not copied.
+                ' A record whose first character is a space is not copied, and the next record
+                ' is read after it.
                 If RecordBuffers(y).Substring(StartPosition - 1, 1) = Space(1) Then
                 Else
                     NumberOfRCDs += 1
@@ -264,8 +265,8 @@ Public Module modGlobal
                     ReDim Preserve RCDs(NumberOfRCDs - 1)
                     Debug.WriteLine(Mid$(RecordBuffers(y), StartPosition, RecordLen))
                     RCDs(NumberOfRCDs - 1) = Mid$(RecordBuffers(y), StartPosition, RecordLen)
-                    StartPosition = StartPosition + RecordLen
                 End If
+                StartPosition = StartPosition + RecordLen
             Next
         Next y
         Return RCDs
@@ -350,11 +351,12 @@ Public Module modGlobal
             If glngloggingLevel = 0 Then
                 glngloggingLevel = 9  'This will prevent future iterations of this code.
                 ' Each probe looks for a marker file named after the assembly and a level. A level
-                ' 1 marker ends the probe at once. Later probes overwrite earlier ones, so the
-                ' highest of 2, 4, 6 and 8 present wins. With no marker the level stays 9.
+                ' 1 marker ends the probe at once and goes on to open the log file. Later probes
+                ' overwrite earlier ones, so the highest of 2, 4, 6 and 8 present wins. With no
+                ' marker the level stays 9.
                 If Len(RTrim$(Dir$(teltanorPath & UCase$("DEBUG" & My.Application.Info.AssemblyName & "1.LVL"), FileAttribute.Normal))) > 0 Then
                     glngloggingLevel = 1
-                    Exit Sub
+                    GoTo OpenLogFile
                 End If
 
                 If Len((RTrim$(Dir$(teltanorPath & UCase$("DEBUG" & My.Application.Info.AssemblyName & "2.LVL"), FileAttribute.Normal)))) > 0 Then
@@ -378,6 +380,7 @@ Public Module modGlobal
                 '=============================================================
                 If glngloggingLevel = 9 Then Exit Sub
 
+OpenLogFile:
                 '=============================================================
                 'Form log file name if we had not done so previously
                 '=============================================================

@@ -72,8 +72,49 @@ Public Class AttachmentTests
             Assert.Contains(seen, Function(m) m.StartsWith("SocketConnected"))
             Assert.Contains(seen, Function(m) m.StartsWith("SocketDataReceived"))
             client.Service.TriggerSocketcallback(token, "relayed")
-            Assert.Equal("SocketConnected relayed", client.NextMessage())
+            Assert.Equal("SocketDataReceived relayed", client.NextMessage())
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub LookupReturnsWhenMF01IsMissingOrUnreachable()
+        Using client As New WcfClient
+            Dim token = Connected(client)
+            DisconnectMF01Socket("ServiceHost")
+            Try
+                Dim info = StandIn.SocketInfo()
+                For Each table In {New IAttachService.ServerInfo() {}, New IAttachService.ServerInfo() {New IAttachService.ServerInfo(IAttachService.ServerType.Linux, IAttachService.ServerNames.MF01, "127.0.0.1", CStr(StandIn.FreePort()))}}
+                    info.ServerInfoTable = table
+                    client.Service.SetGlobalSocketInfo(info)
+                    Dim lookup = Threading.Tasks.Task.Run(Function() client.Service.GetAttachmentsList(token, IAttachService.AttachmentAppID.AccountsPayable, IAttachService.AttachmentDocType.APY_Requisition, "000001", "39", "08"))
+                    Assert.True(lookup.Wait(20000))
+                    Assert.False(lookup.Result.HasFiles)
+                Next
+            Finally
+                client.Service.SetGlobalSocketInfo(StandIn.SocketInfo())
+            End Try
+            Assert.True(client.Service.GetAttachmentsList(token, IAttachService.AttachmentAppID.AccountsPayable, IAttachService.AttachmentDocType.APY_Requisition, "000001", "39", "08").HasFiles)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AttachmentDataKeepsItsCommentsOverTheWire()
+        Dim data As New AttachmentData
+        data.SetReqAttachmentComment(New String("r"c, 60) & "second half")
+        data.SetPOAttachmentComment("po")
+        Dim serializer As New Runtime.Serialization.DataContractSerializer(GetType(AttachmentData))
+        Using stream As New IO.MemoryStream
+            serializer.WriteObject(stream, data)
+            stream.Position = 0
+            Dim back = CType(serializer.ReadObject(stream), AttachmentData)
+            Assert.Equal({New String("r"c, 60), "second half"}, back.ReqAttachmentComment)
+            Assert.Equal({"po"}, back.POAttachmentComment)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SplitRecordsSkipsABlankRecordAndKeepsTheRest()
+        Assert.Equal({"AAA", "BBB"}, SplitRecords({"AAA   BBB"}, 3))
     End Sub
 
 End Class

@@ -77,6 +77,15 @@ Public Class SessionTests
     End Sub
 
     <Fact>
+    Public Sub AMessageToAnAppWithoutCallbackReachesNoOtherApp()
+        Using a As New WcfClient, b As New WcfClient
+            Dim ta = Subscribe(a, "Payroll"), tb = b.Service.Connect("Vendors")
+            a.Service.SendMessageToApp(ta, tb, "private")
+            Assert.Equal("""private"" was sent to Vendors", a.NextMessage())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AnAppNameIsTrimmedAndCutTo40()
         Using a As New WcfClient
             Dim token = a.Service.Connect("  " & New String("n"c, 50) & " ")

@@ -35,4 +35,42 @@ Public Class SocketTestWindowTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ASocketAskedForByAnEventDuringAPendingConnectDoesNotHangTheWindow()
+        Dim silent As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        silent.Start()
+        Dim info = StandIn.SocketInfo()
+        info.ServerInfoTable = {New IAttachService.ServerInfo(IAttachService.ServerType.Linux, IAttachService.ServerNames.MF01, "127.0.0.1", CStr(CType(silent.LocalEndpoint, Net.IPEndPoint).Port))}
+        Using client As New WcfClient
+            client.Service.SetGlobalSocketInfo(info)
+            client.Service.GetCurrentVersion()
+        End Using
+        DisconnectMF01Socket("ServiceHost")
+        Dim nestedReturned As Boolean
+        ' The window connects to a server that never answers; meanwhile its timer asks for the attachments' socket.
+        Dim ui As New Threading.Thread(Sub()
+                                          Using form As New frmSocketTest, timer As New Timer With {.Interval = 200}
+                                              form.Show()
+                                              AddHandler timer.Tick, Sub()
+                                                                         timer.Stop()
+                                                                         TestGetAttachmentsList("ServiceHost")
+                                                                         nestedReturned = True
+                                                                         silent.Stop()
+                                                                     End Sub
+                                              timer.Start()
+                                              Find(Of Button)(form, "btnSend").PerformClick()
+                                          End Using
+                                      End Sub) With {.IsBackground = True}
+        ui.Start()
+        Try
+            Assert.True(ui.Join(30000))
+            Assert.True(nestedReturned)
+        Finally
+            silent.Stop()
+            Using client As New WcfClient
+                client.Service.SetGlobalSocketInfo(StandIn.SocketInfo())
+            End Using
+        End Try
+    End Sub
+
 End Class
