@@ -28,6 +28,9 @@ Public Class ControlCenterWindow
             ' the thread that first made one (maybe another test's), so this thread gets its own context and runs what
             ' is posted to it while it pumps the window; the one before is put back afterwards.
             Dim previous = Threading.SynchronizationContext.Current
+            ' The click's first use of Entrypoint makes its frmMain, and a new control puts Mono's WinForms context
+            ' back on this thread before the worker starts: make it now, before this thread's own context is set.
+            Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(GetType(frmMain).Assembly.GetType("LorroZo.WCFServices.Services.Entrypoint").TypeHandle)
             Form = New frmMain
             Form.Show()
             Dim context As New PumpedContext
