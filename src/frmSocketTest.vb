@@ -146,8 +146,9 @@ Partial Public Class frmSocketTest
     Private Delegate Sub SetStatusCallback1(ByVal msg As Object)
 
     ''' <summary>
-    ''' Safe to call from any thread: off the UI thread it calls itself again through Invoke with
-    ''' the trimmed text. Invoke waits until the line is added, so lines keep their order.
+    ''' Safe to call from any thread: off the UI thread it calls itself again through BeginInvoke
+    ''' with the trimmed text. The lines are queued in order, and the socket thread does not wait
+    ''' for the UI thread while UpdateStatus1 holds the lock that the UI thread's own updates take.
     ''' </summary>
     Private Sub SetStatus1(msg As Object)
         Try
@@ -162,7 +163,7 @@ Partial Public Class frmSocketTest
             If Me.ListBox1.InvokeRequired Then
                 ' This is a worker thread so delegate the task.
                 Dim d As New SetStatusCallback1(AddressOf SetStatus1)
-                Me.Invoke(d, s)
+                Me.BeginInvoke(d, s)
             Else
                 Me.ListBox1.Items.Add(s)
                 ' Scrolls so the newest line is always in view.

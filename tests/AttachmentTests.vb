@@ -129,7 +129,7 @@ Public Class AttachmentViewerTests
             Dim token = client.Service.Connect("Purchasing")
             client.Service.DisplayAttachment(token, IAttachService.AttachmentAppID.AccountsPayable, IAttachService.AttachmentDocType.APY_Requisition, "000001", "39", "08", 2)
             For i = 1 To 100
-                If IO.File.Exists(log) Then Exit For
+                If IO.File.Exists(log) AndAlso IO.File.ReadAllText(log).EndsWith(Environment.NewLine) Then Exit For ' the viewer's line is written after the file is made
                 Threading.Thread.Sleep(100)
             Next
             Assert.Contains("1.2.000001.39.08.Purchasing.2", IO.File.ReadAllText(log))
