@@ -95,13 +95,11 @@ Public Class AttachService
     Private Shared _createSocketLock As New Object()
     Private Shared _channelLock As New Object()
     Private Shared _sessionIDMapLock As New Object()
-    Private Shared _clientLogLock As New Object()
     Private Shared __correspondenceLock As New Object()
     Private Shared _clientListLock As New Object()
     Private Shared _connectLock As New Object()
     Private Shared _disconnectLock As New Object()
     Private Shared _unsubscribeLock As New Object()
-    Private Shared _callbackLock As New Object()
 
 #End Region
 

@@ -63,7 +63,6 @@ Partial Public Class frmSocketTest
     Private sName As IAttachService.ServerNames = IAttachService.ServerNames.MF01
     Private _lock As New Object
     Private WithEvents bw As New System.ComponentModel.BackgroundWorker
-    Private pendingMsg As String
 
     Public Sub New()
 
