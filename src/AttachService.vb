@@ -964,11 +964,12 @@ Public Class AttachService
 
     Private Shared Sub ThreadSafeCreateSocket(server As String, port As Integer, callback As SocketManager.GlobalSocketCallbackRecepient, appToken As String, serverType As IAttachService.ServerType, serverName As IAttachService.ServerNames, Optional msg As String = "")
         Dim locked As Boolean = False
+        Dim refKey As String = String.Empty
 
         Try
             Monitor.Enter(_createSocketLock, locked)
 
-            Dim refKey As String = String.Concat(appToken, ".", server, ".", port)
+            refKey = String.Concat(appToken, ".", server, ".", port)
 
             ' The map is shared with unsubscribing and socket events, which take _unsubscribeLock.
             SyncLock _unsubscribeLock
@@ -990,6 +991,10 @@ Public Class AttachService
                 If (proxy IsNot Nothing AndAlso proxy.Connected) Then AppTokenSocketHandleMap.Item(refKey) = proxy Else AppTokenSocketHandleMap.Remove(refKey)
             End SyncLock
         Catch ex As Exception
+            ' Drops the empty entry added for a socket whose creation threw.
+            SyncLock _unsubscribeLock
+                AppTokenSocketHandleMap.Remove(refKey)
+            End SyncLock
 
         Finally
             If (locked) Then
