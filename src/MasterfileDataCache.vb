@@ -109,9 +109,9 @@ Partial Public NotInheritable Class MasterfileDataCache
                 Dim len = CacheRec.Name.Length
                 If Mid(CacheRec.Name, len - 5) = "_CACHE" Then
                     Try
-                        Dim tMacheItemInstance = Type.GetType("LorroZo.WCFServices.Services.MasterfileDataCache+" + CacheRec.Name).GetConstructor(Type.EmptyTypes).Invoke(New Object() {})
+                        Dim tCacheItemInstance = Type.GetType("LorroZo.WCFServices.Services.MasterfileDataCache+" + CacheRec.Name).GetConstructor(Type.EmptyTypes).Invoke(New Object() {})
 
-                        Dim tDateTimeStamp = CallByName(tMacheItemInstance, "DateTimeStamp", CallType.Get)
+                        Dim tDateTimeStamp = CallByName(tCacheItemInstance, "DateTimeStamp", CallType.Get)
                         If IsNothing(tDateTimeStamp) Then Continue For
 
                         'Check to see if the file timestamp is the same as the cache version.
@@ -119,7 +119,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                         Dim dv As New DataView(_MasterfileRecs, tFilterString, "FileName", DataViewRowState.CurrentRows)
                         If dv.Count <> 0 AndAlso Not dv(0).Item("DateTime").ToString = DirectCast(tDateTimeStamp, String) Then
                             'Clear any masterfiles so that they will be forced to reload when client asks for the data again
-                            CallByName(tMacheItemInstance, "ClearMasterfiles", CallType.Method)
+                            CallByName(tCacheItemInstance, "ClearMasterfiles", CallType.Method)
                             Dim tFileName As String = TELTANORGlobal.TELTANORPathDataQCCUser & "\MasterFiles\" + CacheRec.Name & ".txt"
                             If File.Exists(tFileName) Then
 
