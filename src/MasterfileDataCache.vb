@@ -471,8 +471,8 @@ Partial Public NotInheritable Class MasterfileDataCache
                 Dim tFileName As String = TELTANORGlobal.TELTANORPathDataQCCUser & "\MasterFiles\" + FileName & ".txt"
                 If File.Exists(tFileName) Then
 
-                    Using sw As New StreamReader(tFileName)
-                        tStr = sw.ReadToEnd
+                    Using sr As New StreamReader(tFileName)
+                        tStr = sr.ReadToEnd
                     End Using
                     DateTimeStamp = Mid(tStr, 1, 16)
                     tStr = CryptoZ.Decrypt(Mid(tStr, 17), "MASTERFILE-CACHE-KEY-PLACEHOLDER")
