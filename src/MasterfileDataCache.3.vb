@@ -357,12 +357,12 @@ Partial Public NotInheritable Class MasterfileDataCache
         Public Shared Function GetARecordAsDLL(ByVal dist As String, ByVal Code As String) As K
             ' Stays the default of K (Nothing for a reference type) whenever no record is
             ' found or any step fails.
-            Dim tst As K
+            Dim result As K
             If String.IsNullOrEmpty(dist) then
-                Return tst
+                Return result
             End If
             If IsNothing(Code) Then
-                Return tst
+                Return result
             End If
             Try
                 Dim TableName As String = GetDistKey(dist)
@@ -386,7 +386,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                 End If
             Catch ex As Exception
             End Try
-            Return tst
+            Return result
         End Function
 
         Public Shared Function GetARecordAsDataRow(ByVal dist As String, ByVal Code As String) As DataRowView  'this is to allow the binding of a record to a form
