@@ -39,7 +39,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                         rowBlank = retTable.NewRow()
                         ' The blank entry's value is CodeLength spaces, e.g. "   " for CodeLength
                         ' 3, not an empty string.
-                        rowBlank.Item(STR_ComboCode) = New String(CType(" ", Char), CodeLength)
+                        rowBlank.Item(STR_ComboCode) = New String(" "c, CodeLength)
                         rowBlank.Item(STR_ComboName) = ""
                         rowBlank.Item(STR_DisplayCodeFirst) = ""
                         rowBlank.Item(STR_DisplayNameFirst) = ""
@@ -484,7 +484,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                     Dim rowBlank As DataRow
                     If IncludeBlankLine = True Then
                         rowBlank = retTable.NewRow()
-                        rowBlank.Item(STR_ComboCode) = New String(CType(" ", Char), CodeLength)
+                        rowBlank.Item(STR_ComboCode) = New String(" "c, CodeLength)
                         rowBlank.Item(STR_ComboName) = ""
                         rowBlank.Item(STR_DisplayCodeFirst) = ""
                         rowBlank.Item(STR_DisplayNameFirst) = ""
@@ -611,7 +611,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                     Dim rowBlank As DataRow = Nothing
                     If IncludeBlankLine = True Then
                         rowBlank = retTable.NewRow()
-                        rowBlank.Item(STR_ComboCode) = New String(CType(" ", Char), CodeLength)
+                        rowBlank.Item(STR_ComboCode) = New String(" "c, CodeLength)
                         rowBlank.Item(STR_ComboName) = ""
                         rowBlank.Item(STR_DisplayCodeFirst) = ""
                         rowBlank.Item(STR_DisplayNameFirst) = ""

@@ -475,7 +475,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                         BlankDR = dt.NewRow
                         ' The blank row's code is CodeLength spaces so it has the same width as
                         ' real codes. It is added to the copy only, never to the cache.
-                        BlankDR.Item(STR_ComboCode) = New String(CType(" ", Char), CodeLength)
+                        BlankDR.Item(STR_ComboCode) = New String(" "c, CodeLength)
                         BlankDR.Item(STR_ComboName) = ""
                         BlankDR.Item(STR_DisplayCodeFirst) = ""
                         BlankDR.Item(STR_DisplayNameFirst) = ""
@@ -485,7 +485,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                     Dim NoCodeDR As DataRow = Nothing
                     If includeZeroCode Then
                         ' E.g. with CodeLength 3 the zero code is "000".
-                        Dim ZeroCode As String = New String(CType("0", Char), CodeLength)
+                        Dim ZeroCode As String = New String("0"c, CodeLength)
                         Dim filter As String = CodeSpec.CodeFieldName & " = '" & ZeroCode & "'"
                         Dim ZeroCodeRows As DataRow() = dt.Select(filter)
                         ' The "no code" row is added only when no row with the zero code exists,
@@ -588,7 +588,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                     Dim BlankDR As DataRow = Nothing
                     If IncludeBlankLine Then
                         BlankDR = dt.NewRow
-                        BlankDR.Item(STR_ComboCode) = New String(CType(" ", Char), CodeLength)
+                        BlankDR.Item(STR_ComboCode) = New String(" "c, CodeLength)
                         BlankDR.Item(STR_ComboName) = ""
                         BlankDR.Item(STR_DisplayCodeFirst) = ""
                         BlankDR.Item(STR_DisplayNameFirst) = ""
@@ -597,7 +597,7 @@ Partial Public NotInheritable Class MasterfileDataCache
 
                     Dim NoCodeDR As DataRow = Nothing
                     If includeZeroCode Then
-                        Dim ZeroCode As String = New String(CType("0", Char), CodeLength)
+                        Dim ZeroCode As String = New String("0"c, CodeLength)
                         Dim filter As String = CodeSpec.CodeFieldName & " = '" & ZeroCode & "'"
                         Dim ZeroCodeRows As DataRow() = dt.Select(filter)
                         If ZeroCodeRows Is Nothing OrElse ZeroCodeRows.Length <= 0 Then
