@@ -305,8 +305,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                     If DRS.Length > 0 Then
                         ' The record is kept as a string in the row and rebuilt into a K object
                         ' here.
-                        Dim RecAsString As String = DRS(0).Item(STR_DllRecord).ToString
-                        RecAsK = GetDLLObjectFromString(RecAsString)
+                        RecAsK = GetDLLObjectFromString(DRS(0).Item(STR_DllRecord).ToString)
                         Return RecAsK
                     End If
 
