@@ -633,7 +633,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                 _internalDS.Tables.Add(newDataTable)
 
                 Dim Msg As String = "Masterfile Data Cache Start Get: " & recordType.Name
-                TELTANORGlobal.AddStatus(5, Msg)
+                TELTANORGlobal.AddStatus(LogLevel.Info, Msg)
 
                 sw = Stopwatch.StartNew()
                 ' Empty district and year leave positions 81-82 and 87-88 as spaces.
@@ -644,7 +644,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                 ' The elapsed time is logged as a TimeSpan, so 1500 ms shows as
                 ' 00:00:01.5000000.
                 Msg = "Masterfile Data Cache End Get: " & recordType.Name & "*************************" & TimeSpan.FromMilliseconds(sw.ElapsedMilliseconds).ToString
-                TELTANORGlobal.AddStatus(5, Msg)
+                TELTANORGlobal.AddStatus(LogLevel.Info, Msg)
             Catch ex As Exception
 
             End Try

@@ -472,7 +472,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                 Dim tempdt As DataTable = GetStructureAsDataTableExpanded(srvCon, strTableName)
                 _internalDS.Tables.Add(tempdt)
                 Dim tempstmt As String = "Masterfile Data Cache Start Get: " + cltType.Name + " for district: " + dist
-                TELTANORGlobal.AddStatus(5, tempstmt)
+                TELTANORGlobal.AddStatus(LogLevel.Info, tempstmt)
                 sw = Stopwatch.StartNew()
 
                 dt = GetMasterFileRecords(dist, "", tempdt, "")
@@ -481,7 +481,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                 sw.Stop()
                 ' With 1500 ms elapsed, the log shows 00:00:01.5000000.
                 tempstmt = "Masterfile Data Cache End Get: " + cltType.Name + "*************************" + TimeSpan.FromMilliseconds(sw.ElapsedMilliseconds).ToString
-                TELTANORGlobal.AddStatus(5, tempstmt)
+                TELTANORGlobal.AddStatus(LogLevel.Info, tempstmt)
             Catch ex As Exception
             End Try
             ' Nothing when the service load fails. The carve-out path above returns earlier

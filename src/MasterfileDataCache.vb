@@ -51,7 +51,7 @@ Partial Public NotInheritable Class MasterfileDataCache
     Public Shared Sub StoreCache()
         sw = Stopwatch.StartNew
         Dim tMsg As String = "Masterfile Data Cache Start Serialize masterfiles*************************" & TimeSpan.FromMilliseconds(sw.ElapsedMilliseconds).ToString
-        TELTANORGlobal.AddStatus(5, tMsg)
+        TELTANORGlobal.AddStatus(LogLevel.Info, tMsg)
 
         Dim Records As System.Reflection.MemberInfo() = GetType(MasterfileDataCache).GetMembers()
         For Each MasterFileRec As System.Reflection.MemberInfo In Records
@@ -67,13 +67,13 @@ Partial Public NotInheritable Class MasterfileDataCache
             End If
         Next
         tMsg = "Masterfile Data Cache Finish Serialize masterfiles*************************" & TimeSpan.FromMilliseconds(sw.ElapsedMilliseconds).ToString
-        TELTANORGlobal.AddStatus(5, tMsg)
+        TELTANORGlobal.AddStatus(LogLevel.Info, tMsg)
         sw.Stop()
     End Sub
     Public Shared Sub RestoreCache()
         sw = Stopwatch.StartNew
         Dim tMsg As String = "Masterfile Data Cache Start Serialize masterfiles*************************" & TimeSpan.FromMilliseconds(sw.ElapsedMilliseconds).ToString
-        TELTANORGlobal.AddStatus(5, tMsg)
+        TELTANORGlobal.AddStatus(LogLevel.Info, tMsg)
 
         MasterfileMasterRecords()
         Dim Records As System.Reflection.MemberInfo() = GetType(MasterfileDataCache).GetMembers()
@@ -90,14 +90,14 @@ Partial Public NotInheritable Class MasterfileDataCache
             End If
         Next
         tMsg = "Masterfile Data Cache Finish Serialize masterfiles*************************" & TimeSpan.FromMilliseconds(sw.ElapsedMilliseconds).ToString
-        TELTANORGlobal.AddStatus(5, tMsg)
+        TELTANORGlobal.AddStatus(LogLevel.Info, tMsg)
         sw.Stop()
 
     End Sub
     Public Shared Sub RefreshCache()
         sw = Stopwatch.StartNew
         Dim tMsg As String = "Masterfile Refresh Data Cache *************************" & TimeSpan.FromMilliseconds(sw.ElapsedMilliseconds).ToString
-        TELTANORGlobal.AddStatus(5, tMsg)
+        TELTANORGlobal.AddStatus(LogLevel.Info, tMsg)
         'currently only getting a list of cached files from the server then verifying the file is the same
         ' on the client.  This logic will force a file reload if the file data is not the same as what is stored on the client.
 
@@ -134,7 +134,7 @@ Partial Public NotInheritable Class MasterfileDataCache
             End If
         Next
         tMsg = "Masterfile Data Refresh Cache Finish*************************" & TimeSpan.FromMilliseconds(sw.ElapsedMilliseconds).ToString
-        TELTANORGlobal.AddStatus(5, tMsg)
+        TELTANORGlobal.AddStatus(LogLevel.Info, tMsg)
         sw.Stop()
     End Sub
     Public Shared Sub ClearAllRecords()
