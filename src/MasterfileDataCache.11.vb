@@ -51,13 +51,13 @@ Partial Public NotInheritable Class MasterfileDataCache
 					dt.Rows.Add(row)
 				End If
 
-				Dim dtYears As New DataTable
-				dtYears = PERPAY_GODFATHER_CACHE.GetAllForDistrict(dist)
+				Dim dtLinks As New DataTable
+				dtLinks = PERPAY_GODFATHER_CACHE.GetAllForDistrict(dist)
 
 				' The district is padded to two digits with zeros, so "5" matches DiNo '05'.
 				' Only link rows of type 'VD' are used.
 				Dim params1 As String = "DiNo= " & "'" & dist.PadLeft(2, "0"c) & "'" & "and RecID= " & "'VD'"
-				Dim dvYears As New DataView(dtYears, params1, "RecID", DataViewRowState.CurrentRows)
+				Dim dvLinks As New DataView(dtLinks, params1, "RecID", DataViewRowState.CurrentRows)
 
 
 				' export applicable rows
@@ -65,8 +65,8 @@ Partial Public NotInheritable Class MasterfileDataCache
 				' Each 'VD' link row pulls every cached row whose No equals its XxNo. One link
 				' can add several rows, and a code linked twice is imported twice unless the
 				' import below rejects it.
-				For Each drvYear As DataRowView In dvYears
-					Dim params2 As String = "No= " & "'" & drvYear("XxNo").ToString & "'"
+				For Each drvLink As DataRowView In dvLinks
+					Dim params2 As String = "No= " & "'" & drvLink("XxNo").ToString & "'"
 					Dim rows() As DataRow
 					rows = _mySingleton._internalDS.Tables(allKey).Select(params2)
 					For Each r As DataRow In rows

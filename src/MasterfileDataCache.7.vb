@@ -195,10 +195,10 @@ Partial Public NotInheritable Class MasterfileDataCache
                 ' The current selection is read before rebinding and set again afterwards,
                 ' because replacing DataSource changes the selection. An empty string is used
                 ' when nothing was selected.
-                Dim X As Object = ""
+                Dim selValue As Object = ""
                 Try
 
-                    If Not IsNothing(ctl.SelectedValue) Then X = ctl.SelectedValue.ToString()
+                    If Not IsNothing(ctl.SelectedValue) Then selValue = ctl.SelectedValue.ToString()
                 Catch ex As Exception
 
                 End Try
@@ -212,7 +212,7 @@ Partial Public NotInheritable Class MasterfileDataCache
                             .DisplayMember = STR_DisplayNameFirst
                         End If
                         .ValueMember = STR_ComboCode
-                        .SelectedValue = X
+                        .SelectedValue = selValue
                     End With
                 Catch ex As Exception
 
