@@ -224,11 +224,9 @@ Partial Public NotInheritable Class MasterfileDataCache
             ' Nothing.
             Dim dt As New DataTable
             Try
-                Dim DistrictLinkedTable As DataTable = Nothing
-
                 ' A null or empty dist returns Nothing, not an empty table, and does so before the
                 ' cache is loaded.
-                If String.IsNullOrEmpty(dist) Then Return DistrictLinkedTable
+                If String.IsNullOrEmpty(dist) Then Return Nothing
 
                 ' Ensure portion of database is in our cache
                 Dim tableName As String = GetAllKey()
@@ -533,11 +531,10 @@ Partial Public NotInheritable Class MasterfileDataCache
 
                 ' By default return the correct type of table in case IncludeBlankLine = True
                 ' but we don't have any records.
-                Dim DistrictLinkedTable As DataTable = Nothing
 
                 ' Unlike the profile version, the cache is loaded before this check, so even an
                 ' empty dist pulls the table in before Nothing is returned.
-                If String.IsNullOrEmpty(dist) Then Return DistrictLinkedTable
+                If String.IsNullOrEmpty(dist) Then Return Nothing
 
                 dt = _mySingleton._internalDS.Tables(tableName).Copy
                 dt.Clear()

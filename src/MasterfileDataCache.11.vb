@@ -26,9 +26,8 @@ Partial Public NotInheritable Class MasterfileDataCache
 					_mySingleton.GetRecordsFromDatabase()
 				End If
 
-				Dim dtt As DataTable = Nothing
 				' An empty district gives Nothing rather than an empty table.
-				If String.IsNullOrEmpty(dist) Then Return dtt
+				If String.IsNullOrEmpty(dist) Then Return Nothing
 
 				' copy the "All" datatable's schema
 				dt = _mySingleton._internalDS.Tables(allKey).Copy()
@@ -236,10 +235,9 @@ Partial Public NotInheritable Class MasterfileDataCache
 
 			Dim dt As New DataTable
 			Try
-				Dim dtt As DataTable = Nothing
 				' Both district and year are required. Either one empty gives Nothing.
-				If String.IsNullOrEmpty(dist) Then Return dtt
-				If String.IsNullOrEmpty(year) Then Return dtt
+				If String.IsNullOrEmpty(dist) Then Return Nothing
+				If String.IsNullOrEmpty(year) Then Return Nothing
 
 				' Schedules are always read from the shared district "00" rows for the year.
 				' The requested district only decides which of them are kept, through its

@@ -60,11 +60,10 @@ Partial Public NotInheritable Class MasterfileDataCache
         Public Shared Function GetLinkedPaySchedules(ByVal dist As String, ByVal year As String, ByVal IncludeBlankLine As Boolean, ByVal SendAll As Boolean) As DataTable
             Dim mylinkedDT As New DataTable
             Try
-                Dim ResultDT As DataTable = Nothing
                 ' With an empty district or year this returns Nothing, not an empty table.
                 ' Callers that use the result directly fail inside their own Try blocks.
-                If String.IsNullOrEmpty(dist) Then Return ResultDT
-                If String.IsNullOrEmpty(year) Then Return ResultDT
+                If String.IsNullOrEmpty(dist) Then Return Nothing
+                If String.IsNullOrEmpty(year) Then Return Nothing
                 Dim YearKey = GetYearKey(year)
                 ' The year is loaded on first use, so the first call for a year can hit the
                 ' database.
