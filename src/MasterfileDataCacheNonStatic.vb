@@ -301,7 +301,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
         _MasterfileRecs.Columns.Add("FileName", Type.GetType("System.String"))
         _MasterfileRecs.Columns.Add("DateTime", Type.GetType("System.String"))
         Try
-            Entrypoint._MySocketProxy.SendCommand(Entrypoint._MySocketProxy.TaskInfo, New LorroZo.ConstantsAndStructures.TELTANORDataStructures.ServerCommandInfo(Entrypoint._MySocketProxy.TaskInfo, "05", "01", "00", "N", Space(89)) With {.Database = "SYSCTL", .RecordName = "M_MASTERFILES"}, AddressOf ProcessMasterfileMasterRecords, AddressOf HandlMasterfileMasterRecordsTimeout)
+            Entrypoint._MySocketProxy.SendCommand(Entrypoint._MySocketProxy.TaskInfo, New LorroZo.ConstantsAndStructures.TELTANORDataStructures.ServerCommandInfo(Entrypoint._MySocketProxy.TaskInfo, "05", "01", "00", "N", Space(89)) With {.Database = "SYSCTL", .RecordName = "M_MASTERFILES"}, AddressOf ProcessMasterfileMasterRecords, AddressOf HandleMasterfileMasterRecordsTimeout)
         Catch ex As Exception
             ' No request went out, so no reply will clear the flag.
             _IsProcessing = False
@@ -349,7 +349,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
         End Select
     End Sub
 
-    Private Shared Sub HandlMasterfileMasterRecordsTimeout(ByVal sender As Object)
+    Private Shared Sub HandleMasterfileMasterRecordsTimeout(ByVal sender As Object)
         _IsProcessing = False
     End Sub
 
