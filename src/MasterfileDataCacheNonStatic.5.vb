@@ -33,15 +33,15 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                         ' The zero code fills the code length with zeros, so a length of 4 gives
                         ' "0000". It is added only when no row already has that value in the
                         ' spec's code field, so the list never shows it twice.
-                        Dim CodeIndependence As String = New String("0"c, CodeLength)
-                        Dim Selstr As String = CodeSpec.CodeFieldName & " = '" & CodeIndependence & "'"
+                        Dim zeroCode As String = New String("0"c, CodeLength)
+                        Dim Selstr As String = CodeSpec.CodeFieldName & " = '" & zeroCode & "'"
                         Dim drs() As DataRow = dtStadedprofile.Select(Selstr)
                         If drs Is Nothing OrElse drs.Length <= 0 Then
                             Dim drBlank As DataRow = dtStadedprofile.NewRow
-                            drBlank(STR_ComboCode) = CodeIndependence
+                            drBlank(STR_ComboCode) = zeroCode
                             drBlank(STR_ComboName) = STR_NOCODE
-                            drBlank(STR_DisplayCodeFirst) = CodeIndependence & " - NO CODE"
-                            drBlank(STR_DisplayNameFirst) = "NO CODE - (" & CodeIndependence & ")"
+                            drBlank(STR_DisplayCodeFirst) = zeroCode & " - NO CODE"
+                            drBlank(STR_DisplayNameFirst) = "NO CODE - (" & zeroCode & ")"
                             dtStadedprofile.Rows.Add(drBlank)
                         End If
                     End If
@@ -110,16 +110,16 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
             Try
                 Dim dtProfiles As New DataTable
                 dtProfiles = MasterfileDataCache.PERPAY_M_STA_DED_PROFLE_CACHE.GetLinkedStaDedProfile(dist, False, False)
-                Dim strCode As String = ""
+                Dim strFilter As String = ""
                 ' The code is padded to the code length with the spec's padding character, on the
                 ' side the spec names, so that it matches the stored ComboCode. For example, "7"
                 ' left-padded with '0' to 4 gives "0007".
                 If CodeSpecInt.CodePadRight = True Then
-                    strCode = "ComboCode = '" & Code.PadRight(CodeLength, CodePaddingChar) & "'"
+                    strFilter = "ComboCode = '" & Code.PadRight(CodeLength, CodePaddingChar) & "'"
                 Else
-                    strCode = "ComboCode = '" & Code.PadLeft(CodeLength, CodePaddingChar) & "'"
+                    strFilter = "ComboCode = '" & Code.PadLeft(CodeLength, CodePaddingChar) & "'"
                 End If
-                Dim drs() As DataRow = dtProfiles.Select(strCode)
+                Dim drs() As DataRow = dtProfiles.Select(strFilter)
                 If drs.Length > 0 Then
                     ' The row holds the record as a string in STR_DllRecord, and that string is
                     ' turned back into an M_STA_DED_PROFLE.
@@ -267,15 +267,15 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                     End If
                     'begin QA Update insert 
                     If includeZeroCode = True Then
-                        Dim CodeIndependence As String = New String("0"c, CodeLength)
-                        Dim Selstr As String = CodeSpec.CodeFieldName & " = '" & CodeIndependence & "'"
+                        Dim zeroCode As String = New String("0"c, CodeLength)
+                        Dim Selstr As String = CodeSpec.CodeFieldName & " = '" & zeroCode & "'"
                         Dim drs() As DataRow = dtVolDeds.Select(Selstr)
                         If drs Is Nothing OrElse drs.Length <= 0 Then
                             Dim drBlank As DataRow = dtVolDeds.NewRow
-                            drBlank(STR_ComboCode) = CodeIndependence
+                            drBlank(STR_ComboCode) = zeroCode
                             drBlank(STR_ComboName) = STR_NOCODE
-                            drBlank(STR_DisplayCodeFirst) = CodeIndependence & " - NO CODE"
-                            drBlank(STR_DisplayNameFirst) = "NO CODE - (" & CodeIndependence & ")"
+                            drBlank(STR_DisplayCodeFirst) = zeroCode & " - NO CODE"
+                            drBlank(STR_DisplayNameFirst) = "NO CODE - (" & zeroCode & ")"
                             dtVolDeds.Rows.Add(drBlank)
                         End If
                     End If
@@ -417,15 +417,15 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                     End If
                     'begin QA Update insert 
                     If includeZeroCode = True Then
-                        Dim CodeIndependence As String = New String("0"c, CodeLength)
-                        Dim Selstr As String = CodeSpec.CodeFieldName & " = '" & CodeIndependence & "'"
+                        Dim zeroCode As String = New String("0"c, CodeLength)
+                        Dim Selstr As String = CodeSpec.CodeFieldName & " = '" & zeroCode & "'"
                         Dim drs() As DataRow = dtVolDeds.Select(Selstr)
                         If drs Is Nothing OrElse drs.Length <= 0 Then
                             Dim drBlank As DataRow = dtVolDeds.NewRow
-                            drBlank(STR_ComboCode) = CodeIndependence
+                            drBlank(STR_ComboCode) = zeroCode
                             drBlank(STR_ComboName) = STR_NOCODE
-                            drBlank(STR_DisplayCodeFirst) = CodeIndependence & " - NO CODE"
-                            drBlank(STR_DisplayNameFirst) = "NO CODE - (" & CodeIndependence & ")"
+                            drBlank(STR_DisplayCodeFirst) = zeroCode & " - NO CODE"
+                            drBlank(STR_DisplayNameFirst) = "NO CODE - (" & zeroCode & ")"
                             dtVolDeds.Rows.Add(drBlank)
                         End If
                     End If
@@ -580,30 +580,30 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
         Public Sub PopulateLinkedComboBox(ByVal dist As String, ByVal year As String, ByVal IncludeBlankLine As Boolean, ByVal includeZeroCode As Boolean, ByVal sortMode As MasterfileSortMode, ByVal display As DisplayMode, ByRef ctl As GUI.Controls.TELTANORComboBox)
             If String.IsNullOrEmpty(dist) = False Then
                 Try
-                    Dim dtDedSchedues As New DataTable
+                    Dim dtDedSchedules As New DataTable
                     ' The year is not checked here. GetLinkedDedSchedule returns Nothing for an
                     ' empty year.
-                    dtDedSchedues = MasterfileDataCache.PERPAY_M_DED_SCHEDULE_CACHE.GetLinkedDedSchedule(dist, year, False, False)
+                    dtDedSchedules = MasterfileDataCache.PERPAY_M_DED_SCHEDULE_CACHE.GetLinkedDedSchedule(dist, year, False, False)
                     If IncludeBlankLine = True Then
-                        Dim drBlank As DataRow = dtDedSchedues.NewRow
+                        Dim drBlank As DataRow = dtDedSchedules.NewRow
                         drBlank(STR_ComboCode) = New String(" "c, CodeLength)
                         drBlank(STR_ComboName) = ""
                         drBlank(STR_DisplayCodeFirst) = ""
                         drBlank(STR_DisplayNameFirst) = ""
-                        dtDedSchedues.Rows.Add(drBlank)
+                        dtDedSchedules.Rows.Add(drBlank)
                     End If
                     'begin QA Update insert 
                     If includeZeroCode = True Then
-                        Dim CodeIndependence As String = New String("0"c, CodeLength)
-                        Dim Selstr As String = CodeSpec.CodeFieldName & " = '" & CodeIndependence & "'"
-                        Dim drs() As DataRow = dtDedSchedues.Select(Selstr)
+                        Dim zeroCode As String = New String("0"c, CodeLength)
+                        Dim Selstr As String = CodeSpec.CodeFieldName & " = '" & zeroCode & "'"
+                        Dim drs() As DataRow = dtDedSchedules.Select(Selstr)
                         If drs Is Nothing OrElse drs.Length <= 0 Then
-                            Dim drBlank As DataRow = dtDedSchedues.NewRow
-                            drBlank(STR_ComboCode) = CodeIndependence
+                            Dim drBlank As DataRow = dtDedSchedules.NewRow
+                            drBlank(STR_ComboCode) = zeroCode
                             drBlank(STR_ComboName) = STR_NOCODE
-                            drBlank(STR_DisplayCodeFirst) = CodeIndependence & " - NO CODE"
-                            drBlank(STR_DisplayNameFirst) = "NO CODE - (" & CodeIndependence & ")"
-                            dtDedSchedues.Rows.Add(drBlank)
+                            drBlank(STR_DisplayCodeFirst) = zeroCode & " - NO CODE"
+                            drBlank(STR_DisplayNameFirst) = "NO CODE - (" & zeroCode & ")"
+                            dtDedSchedules.Rows.Add(drBlank)
                         End If
                     End If
                     'end of QA Update insert
@@ -615,7 +615,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                         Else
                             SortCol = STR_ComboCode
                         End If
-                        dtDedSchedues.DefaultView.Sort = SortCol & " ASC"
+                        dtDedSchedules.DefaultView.Sort = SortCol & " ASC"
                     Catch ex As Exception
 
                     End Try
@@ -632,7 +632,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
 
                     Try
                         With ctl
-                            .DataSource = dtDedSchedues
+                            .DataSource = dtDedSchedules
                             If display = DisplayMode.CodeFirst Then
                                 .DisplayMember = STR_DisplayCodeFirst
                             Else
