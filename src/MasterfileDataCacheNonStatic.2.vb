@@ -490,12 +490,12 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                 End Try
 
                 'at this point, we've built a DT with the records we need for the data binding
-                Dim sqlVal As String = ""
+                Dim selVal As String = ""
                 ' The old value is read before DataSource is replaced, because rebinding
                 ' resets the selection.
                 Try
                     If Not IsNothing(ctl.SelectedValue) Then
-                        sqlVal = ctl.SelectedValue.ToString
+                        selVal = ctl.SelectedValue.ToString
                     End If
                 Catch ex As Exception
                 End Try
@@ -512,7 +512,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                             .DisplayMember = STR_DisplayNameFirst
                         End If
                         .ValueMember = STR_ComboCode
-                        .SelectedValue = sqlVal
+                        .SelectedValue = selVal
                     End With
                 Catch ex As Exception
                 End Try
