@@ -636,9 +636,8 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
             Dim ResultTable As New DataTable
             Try
 
-                Dim bContinue As DataTable = Nothing
                 If String.IsNullOrEmpty(dist) Then
-                    Return bContinue
+                    Return Nothing
                 End If
                 Dim key As String = GetAllKey()
                 If Not _internalDS.Tables.Contains(key) Then

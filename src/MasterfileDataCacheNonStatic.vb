@@ -419,9 +419,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
 
                 'sort the table
                 Try
-                    Dim sort As String = ""
-                    sort = STR_ComboCode
-                    dtReturn.DefaultView.Sort = sort & " ASC"
+                    dtReturn.DefaultView.Sort = STR_ComboCode & " ASC"
                 Catch ex As Exception
 
                 End Try
@@ -478,9 +476,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
 
                 'sort the table
                 Try
-                    Dim sort As String = ""
-                    sort = STR_ComboCode
-                    dtReturn.DefaultView.Sort = sort & " ASC"
+                    dtReturn.DefaultView.Sort = STR_ComboCode & " ASC"
                 Catch ex As Exception
 
                 End Try
