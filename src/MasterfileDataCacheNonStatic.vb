@@ -68,7 +68,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
     Public Shared Sub StoreCache()
         sw = Stopwatch.StartNew()
         Dim strMsg As String = "Masterfile Data Cache Start Serialize masterfiles*************************" & TimeSpan.FromMilliseconds(sw.ElapsedMilliseconds).ToString()
-        TELTANORGlobal.AddStatus(5, strMsg)
+        TELTANORGlobal.AddStatus(TELTANORGlobal.EnumStatusLevelType.INFORMATION, strMsg)
         For Each mi As MemberInfo In GetType(MasterfileDataCache).GetMembers()
             If mi.GetType().IsClass Then
                 Dim intLen As Integer = mi.Name.Length
@@ -82,14 +82,14 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
             End If
         Next
         strMsg = "Masterfile Data Cache Finish Serialize masterfiles*************************" & TimeSpan.FromMilliseconds(sw.ElapsedMilliseconds).ToString()
-        TELTANORGlobal.AddStatus(5, strMsg)
+        TELTANORGlobal.AddStatus(TELTANORGlobal.EnumStatusLevelType.INFORMATION, strMsg)
         sw.Stop()
     End Sub
 
     Public Shared Sub RestoreCache()
         sw = Stopwatch.StartNew()
         Dim strMsg As String = "Masterfile Data Cache Start Serialize masterfiles*************************" & TimeSpan.FromMilliseconds(sw.ElapsedMilliseconds).ToString()
-        TELTANORGlobal.AddStatus(5, strMsg)
+        TELTANORGlobal.AddStatus(TELTANORGlobal.EnumStatusLevelType.INFORMATION, strMsg)
         MasterfileMasterRecords()
         For Each mi As MemberInfo In GetType(MasterfileDataCache).GetMembers()
             If mi.GetType().IsClass Then
@@ -104,14 +104,14 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
             End If
         Next
         strMsg = "Masterfile Data Cache Finish Serialize masterfiles*************************" & TimeSpan.FromMilliseconds(sw.ElapsedMilliseconds).ToString()
-        TELTANORGlobal.AddStatus(5, strMsg)
+        TELTANORGlobal.AddStatus(TELTANORGlobal.EnumStatusLevelType.INFORMATION, strMsg)
         sw.Stop()
     End Sub
 
     Public Shared Sub RefreshCache()
         sw = Stopwatch.StartNew()
         Dim strMsg As String = "Masterfile Refresh Data Cache *************************" & TimeSpan.FromMilliseconds(sw.ElapsedMilliseconds).ToString()
-        TELTANORGlobal.AddStatus(5, strMsg)
+        TELTANORGlobal.AddStatus(TELTANORGlobal.EnumStatusLevelType.INFORMATION, strMsg)
         MasterfileMasterRecords()
         For Each mi As MemberInfo In GetType(MasterfileDataCache).GetMembers()
             If mi.GetType().IsClass Then
@@ -141,7 +141,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
             End If
         Next
         strMsg = "Masterfile Data Refresh Cache Finish*************************" & TimeSpan.FromMilliseconds(sw.ElapsedMilliseconds).ToString()
-        TELTANORGlobal.AddStatus(5, strMsg)
+        TELTANORGlobal.AddStatus(TELTANORGlobal.EnumStatusLevelType.INFORMATION, strMsg)
         sw.Stop()
     End Sub
 
