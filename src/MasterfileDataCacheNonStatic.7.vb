@@ -598,7 +598,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                     Try
                         ' Substring is 0-based, so this takes characters 65-80 of the reply. A
                         ' shorter reply throws, and the stamp becomes 16 spaces.
-                        DateTimeStamp = CStr(strInfo.Substring(64, 16))
+                        DateTimeStamp = strInfo.Substring(64, 16)
                     Catch ex As Exception
                         DateTimeStamp = Space(16)
                     End Try
@@ -676,7 +676,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
         ''' </summary>
         Public Function GetARecordAsDLL(Code As String) As K
 
-            If IsNothing(Code) Then Return (CType(Nothing, K))
+            If IsNothing(Code) Then Return Nothing
 
             Try
                 Dim allKeyName As String = MasterfileDataCacheNonStatic.GetAllKey
@@ -697,14 +697,14 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                 If rows.Length > 0 Then
                     Return (GetDLLObjectFromString(rows(0).Item(STR_DllRecord).ToString))
                 Else
-                    Return (CType(Nothing, K))
+                    Return Nothing
                 End If
 
             Catch ex As Exception
 
             End Try
 
-            Return (CType(Nothing, K))
+            Return Nothing
 
         End Function
         ''' <summary>
