@@ -84,11 +84,10 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
 
             Try
                 'populate the lists if not already there
-                Dim all_str As String = MasterfileDataCacheNonStatic.GetAllKey
 
                 ' Loads only when the all-records table is missing. Failures are swallowed, so
                 ' callers may simply find an empty cache.
-                If Not _internalDS.Tables.Contains(all_str) Then GetRecordsFromDatabase()
+                If Not _internalDS.Tables.Contains(MasterfileDataCacheNonStatic.GetAllKey) Then GetRecordsFromDatabase()
 
             Catch ex As Exception
             End Try
