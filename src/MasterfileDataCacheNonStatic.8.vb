@@ -145,12 +145,12 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                 End Try
 
                 'preserve the selected value before setting the data source
-                Dim selectdCmbValue As String = ""
+                Dim selectedCmbValue As String = ""
                 ' The current value is read before DataSource changes. Rebinding replaces the
                 ' list, and the old selection would otherwise be lost.
                 Try
                     If Not IsNothing(ctl.SelectedValue) Then
-                        selectdCmbValue = ctl.SelectedValue.ToString
+                        selectedCmbValue = ctl.SelectedValue.ToString
                     End If
                 Catch ex As Exception
                 End Try
@@ -170,7 +170,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                         .ValueMember = STR_ComboCode
                         ' The old value is reapplied after ValueMember is set, so a rebuild keeps
                         ' the user's choice when that code is still in the list.
-                        .SelectedValue = selectdCmbValue
+                        .SelectedValue = selectedCmbValue
                     End With
                 Catch ex As Exception
 
@@ -290,10 +290,10 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                 End Try
 
                 'preserve the selected value before setting the data source
-                Dim selectdCmbValue As String = ""
+                Dim selectedCmbValue As String = ""
                 Try
                     If Not IsNothing(ctl.SelectedValue) Then
-                        selectdCmbValue = ctl.SelectedValue.ToString
+                        selectedCmbValue = ctl.SelectedValue.ToString
                     End If
                 Catch ex As Exception
                 End Try
@@ -309,7 +309,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                             .DisplayMember = STR_DisplayNameFirst
                         End If
                         .ValueMember = STR_ComboCode
-                        .SelectedValue = selectdCmbValue
+                        .SelectedValue = selectedCmbValue
                     End With
                 Catch ex As Exception
 
@@ -751,10 +751,10 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                 End Try
 
                 'preserve the selected value before setting the data source
-                Dim selectdCmbValue As String = ""
+                Dim selectedCmbValue As String = ""
                 Try
                     If Not IsNothing(ctl.SelectedValue) Then
-                        selectdCmbValue = ctl.SelectedValue.ToString
+                        selectedCmbValue = ctl.SelectedValue.ToString
                     End If
                 Catch ex As Exception
                 End Try
@@ -770,7 +770,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                             .DisplayMember = STR_DisplayNameFirst
                         End If
                         .ValueMember = STR_ComboCode
-                        .SelectedValue = selectdCmbValue
+                        .SelectedValue = selectedCmbValue
                     End With
                 Catch ex As Exception
 
