@@ -31,14 +31,14 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
             Try
                 DLLType = GetType(K)
 
-                Dim rDLLType As IMasterfileRetriever
+                Dim rDLLObject As IMasterfileRetriever
                 ' K must have a public constructor taking a single String. Without one,
                 ' CreateInstance throws, the Catch below swallows it, and Nothing is returned.
-                rDLLType = CType(Activator.CreateInstance(DLLType, New Object() {String.Empty}), IMasterfileRetriever)
+                rDLLObject = CType(Activator.CreateInstance(DLLType, New Object() {String.Empty}), IMasterfileRetriever)
 
                 'Build the Masterfile Code Dataset with NO RECORDS
                 Dim emptyKey As String = GetAllKey()
-                structureTable = GetStructureAsDataTableExpanded(rDLLType, emptyKey)
+                structureTable = GetStructureAsDataTableExpanded(rDLLObject, emptyKey)
                 ' The table is registered under the all key before any records are fetched. If the
                 ' fetch below throws, the Catch takes it out again, so a later call loads again.
                 _internalDS.Tables.Add(structureTable)
@@ -623,8 +623,8 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
 
                 DLLType = GetType(K)
 
-                Dim rDLLType As IMasterfileRetriever
-                rDLLType = CType(Activator.CreateInstance(DLLType, New Object() {String.Empty}), IMasterfileRetriever)
+                Dim rDLLObject As IMasterfileRetriever
+                rDLLObject = CType(Activator.CreateInstance(DLLType, New Object() {String.Empty}), IMasterfileRetriever)
 
                 'Build the Masterfile Code Dataset with NO RECORDS
                 Dim dist_site_Key As String = GetDistKey(dist)
@@ -633,7 +633,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                     'we are getting the all code list; use the empty key
                     dist_site_Key = GetAllKey()
                 End If
-                structureTable = GetStructureAsDataTableExpanded(rDLLType, dist_site_Key)
+                structureTable = GetStructureAsDataTableExpanded(rDLLObject, dist_site_Key)
                 _internalDS.Tables.Add(structureTable)
 
 
