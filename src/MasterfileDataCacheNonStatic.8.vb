@@ -627,13 +627,13 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                 rDLLObject = CType(Activator.CreateInstance(DLLType, New Object() {String.Empty}), IMasterfileRetriever)
 
                 'Build the Masterfile Code Dataset with NO RECORDS
-                Dim dist_site_Key As String = GetDistKey(dist)
+                Dim distKey As String = GetDistKey(dist)
                 ' The flag is set only while GetAll loads, and it sends this load to the all key.
                 If GettingAllMasterfiles = True Then
                     'we are getting the all code list; use the empty key
-                    dist_site_Key = GetAllKey()
+                    distKey = GetAllKey()
                 End If
-                structureTable = GetStructureAsDataTableExpanded(rDLLObject, dist_site_Key)
+                structureTable = GetStructureAsDataTableExpanded(rDLLObject, distKey)
                 _internalDS.Tables.Add(structureTable)
 
 
