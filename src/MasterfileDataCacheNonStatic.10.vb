@@ -104,10 +104,10 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
 
         Public Shadows Function GetARecordAsDLL(ByVal year As String, ByVal Code As String) As K
 
-            Dim x As K = Nothing
+            Dim ret As K = Nothing
 
-            If String.IsNullOrEmpty(year) Then Return x
-            If IsNothing(Code) Then Return x
+            If String.IsNullOrEmpty(year) Then Return ret
+            If IsNothing(Code) Then Return ret
 
             Try
 
@@ -139,7 +139,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
 
             End Try
 
-            Return x
+            Return ret
 
         End Function
 
