@@ -131,8 +131,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
                 Dim DRs() As DataRow = ds.Tables(yearKey).Select(strFilter)
 
                 If DRs.Length > 0 Then
-                    Dim y As Object = Me.GetDLLObjectFromString(DRs(0)(STR_DllRecord).ToString)
-                    Return y
+                    Return Me.GetDLLObjectFromString(DRs(0)(STR_DllRecord).ToString)
                 End If
 
             Catch ex As Exception
