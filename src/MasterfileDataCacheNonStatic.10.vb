@@ -228,7 +228,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
 
                 'NOTE:  At this point we retrieve code/id/desc/dist
                 Dim msg As String = "Masterfile Data Cache Start Get: " & (theType.Name) & " for year: " & year
-                TELTANORGlobal.AddStatus(5, msg)
+                TELTANORGlobal.AddStatus(TELTANORGlobal.EnumStatusLevelType.INFORMATION, msg)
 
                 sw = Stopwatch.StartNew()
 
@@ -238,7 +238,7 @@ Partial Public NotInheritable Class MasterfileDataCacheNonStatic
 
                 msg = "Masterfile Data Cache End Get: " & (theType.Name) & "*************************" & _
                                 TimeSpan.FromMilliseconds(sw.ElapsedMilliseconds).ToString
-                TELTANORGlobal.AddStatus(5, msg)
+                TELTANORGlobal.AddStatus(TELTANORGlobal.EnumStatusLevelType.INFORMATION, msg)
 
             Catch ex As Exception
                 ' A failed fetch takes its empty table out again, so a later call asks the server again.
