@@ -95,7 +95,7 @@ Public Class AttachService
     Private Shared _createSocketLock As New Object()
     Private Shared _channelLock As New Object()
     Private Shared _sessionIDMapLock As New Object()
-    Private Shared __correspondenceLock As New Object()
+    Private Shared _correspondenceLock As New Object()
     Private Shared _clientListLock As New Object()
     Private Shared _connectLock As New Object()
     Private Shared _disconnectLock As New Object()
@@ -239,8 +239,8 @@ Public Class AttachService
         SyncLock _channelLock
             If (CallbackChannels.ContainsKey(appToken) = False) Then
                 If (CallbackChannels.Count > 0) Then
-                    For Each key1 As KeyValuePair(Of String, IAttachService.IClientMessageCallback) In CallbackChannels
-                        key1.Value.SendMessageToClient(packet)
+                    For Each pair As KeyValuePair(Of String, IAttachService.IClientMessageCallback) In CallbackChannels
+                        pair.Value.SendMessageToClient(packet)
                     Next
                 End If
             Else
@@ -747,7 +747,7 @@ Public Class AttachService
         Return ret
     End Function
 
-    Friend Shared Sub DisplayAttachmentINT(appTokenFrom As String, AppID As IAttachService.AttachmentAppID, DocType As IAttachService.AttachmentDocType, key As String, dist As String, FY As String, attchmentIndex As Integer)
+    Friend Shared Sub DisplayAttachmentINT(appTokenFrom As String, AppID As IAttachService.AttachmentAppID, DocType As IAttachService.AttachmentDocType, key As String, dist As String, FY As String, attachmentIndex As Integer)
         Dim locked As Boolean = False
 
         Try
@@ -770,7 +770,7 @@ Public Class AttachService
                 sb.Append(dist & ".")
                 sb.Append(FY & ".")
                 sb.Append(appName & ".")
-                sb.Append(attchmentIndex.ToString())
+                sb.Append(attachmentIndex.ToString())
 
                 Dim args As String = QuoteCommandLineArgument(sb.ToString())
                 Dim cmd As String = String.Empty
@@ -1121,7 +1121,7 @@ Public Class AttachService
         Dim logEntry As String = String.Empty
 
         Try
-            Monitor.Enter(__correspondenceLock, locked)
+            Monitor.Enter(_correspondenceLock, locked)
 
             If (sender Is Nothing) Then
                 Return String.Empty
@@ -1151,7 +1151,7 @@ Public Class AttachService
 
         Finally
             If (locked) Then
-                Monitor.Exit(__correspondenceLock)
+                Monitor.Exit(_correspondenceLock)
             End If
         End Try
 
