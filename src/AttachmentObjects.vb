@@ -767,12 +767,10 @@ Public Class AttachmentObjects
         End Function
 
         Public Function PercentComplete(pRecCount As Integer) As Integer
-            Dim aAns As Integer
             ' CInt rounds to the nearest whole percent, so 1 of 3 gives 33. A count above
             ' HoldEstimate returns more than 100. A zero estimate (blank or not read yet) gives 0.
             If _HoldEstimate = 0 Then Return 0
-            aAns = CInt((CDbl(pRecCount) / CDbl(_HoldEstimate)) * 100)
-            Return aAns
+            Return CInt((CDbl(pRecCount) / CDbl(_HoldEstimate)) * 100)
         End Function
 
         Public Sub AddFileString(ByVal pData As String)
