@@ -117,13 +117,13 @@ Friend Class SocketManager
     Shared Function CreateSocket(serverType As IAttachService.ServerType, serverName As IAttachService.ServerNames, callback As ISocketCallbackRecepient, Optional msg As String = "") As LorroZo.Sockets.QSSTCPClientProxy
         CreateSocket = Nothing
         Try
-            Dim serversQuery As IAttachService.ServerInfo? = GetServerAndPortForSocket(serverType, serverName)
-            If serversQuery IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(serversQuery.Value.ServerIP) Then
-                If Not String.IsNullOrWhiteSpace(serversQuery.Value.ServerIP) Then
+            Dim serverInfo As IAttachService.ServerInfo? = GetServerAndPortForSocket(serverType, serverName)
+            If serverInfo IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(serverInfo.Value.ServerIP) Then
+                If Not String.IsNullOrWhiteSpace(serverInfo.Value.ServerIP) Then
                     ' Sentinel and key processing are both off for sockets created from
                     ' configuration. A port that Convert.ToInt32 rejects is caught below, and the
                     ' call returns Nothing.
-                    CreateSocket = CreateSocket(serversQuery.Value.ServerIP, Convert.ToInt32(serversQuery.Value.ServerPort), callback, False, False, msg)
+                    CreateSocket = CreateSocket(serverInfo.Value.ServerIP, Convert.ToInt32(serverInfo.Value.ServerPort), callback, False, False, msg)
                 End If
             End If
         Catch ex As Exception
@@ -174,12 +174,12 @@ Friend Class SocketManager
         _busy = False
     End Function
 
-    Private Shared Sub client_ClientConnected(sender As QSSTCPClient, socketInfo As GlobalObjects.TCPSocketKeys)
+    Private Shared Sub client_ClientConnected(sender As QSSTCPClient, socketKeys As GlobalObjects.TCPSocketKeys)
         ' Detached after the first connect, so each client reports its keys only once.
         RemoveHandler sender.ClientConnected, AddressOf client_ClientConnected
         ' This is read back right after the wait in CreateSocket and stored with the socket, so it
         ' belongs to the connection that just finished.
-        _keysInfo = socketInfo
+        _keysInfo = socketKeys
         _connecting = False
     End Sub
 
