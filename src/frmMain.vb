@@ -7,7 +7,7 @@ Public Class frmMain
     Dim stopRequested As Boolean = False
     Private WithEvents worker As New BackgroundWorker With {.WorkerSupportsCancellation = True}
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles btnMF01.Click
+    Private Sub btnMF01_Click(sender As Object, e As EventArgs) Handles btnMF01.Click
         Entrypoint._UseMF01 = True
         btnMF01.Enabled = False : Button3.Enabled = True : worker.RunWorkerAsync()
     End Sub

@@ -78,7 +78,7 @@ Partial Public Class frmSocketTest
     Delegate Sub ButtonTextUpdater(ByVal btn As Button, ByVal txt As String, ByVal enable As Boolean)
     Delegate Sub GroupBoxTextUpdater(ByVal GB As GroupBox, ByVal txt As String, ByVal enable As Boolean)
 
-    Private Sub btnSend_Click2(sender As Object, e As EventArgs) Handles btnSend.Click
+    Private Sub btnSend_Click(sender As Object, e As EventArgs) Handles btnSend.Click
         ' Only hp3k gives the HP type. Both linux01 and Test Server give Linux.
         If rbHP.Checked Then
             sType = IAttachService.ServerType.HP
@@ -102,7 +102,7 @@ Partial Public Class frmSocketTest
 
     End Sub
 
-    Private Sub btn_Multi_Click2(sender As Object, e As EventArgs) Handles btn_Multi.Click
+    Private Sub btn_Multi_Click(sender As Object, e As EventArgs) Handles btn_Multi.Click
         If _proxyMF01 Is Nothing OrElse Not _proxyMF01.Connected Then
             ' Uses the server type saved by the last Connect click. gbMulti stays disabled until
             ' ClientConnected, so Connect has always run before this button can be clicked.
@@ -198,7 +198,7 @@ Partial Public Class frmSocketTest
     ''' <summary>
     ''' Closes the socket along with the form. Errors are ignored so closing is never blocked.
     ''' </summary>
-    Private Sub Form1_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmSocketTest_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Try
             If Not _proxyMF01 Is Nothing Then
                 _proxyMF01.Disconnect()
@@ -208,7 +208,7 @@ Partial Public Class frmSocketTest
     End Sub
 
 
-    Private Sub Button1_Click(sender As System.Object, e As System.EventArgs) Handles btnDisconnect.Click
+    Private Sub btnDisconnect_Click(sender As System.Object, e As System.EventArgs) Handles btnDisconnect.Click
         Try
             ' This button is enabled only after ClientConnected, so a proxy exists by then. Errors
             ' are ignored.
@@ -217,7 +217,7 @@ Partial Public Class frmSocketTest
         End Try
     End Sub
 
-    Private Sub Form1_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmSocketTest_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         rbLinux.Checked = True
         On Error Resume Next
         If Me.WindowState = FormWindowState.Minimized Then
@@ -285,7 +285,7 @@ Partial Public Class frmSocketTest
 
     End Sub
 
-    Private Sub Button1_Click_1(sender As System.Object, e As System.EventArgs) Handles Button1.Click
+    Private Sub Button1_Click(sender As System.Object, e As System.EventArgs) Handles Button1.Click
         On Error Resume Next
         ListBox1.Items.Clear()
     End Sub
