@@ -60,7 +60,7 @@ Module Entrypoint
                 Environment.Exit(EXIT_ABNORMAL)
             End If
 
-        Catch generatedExceptionName As System.Exception
+        Catch ex As System.Exception
             Environment.Exit(EXIT_ABNORMAL)
         End Try
     End Sub
@@ -84,7 +84,7 @@ Module Entrypoint
             If MsgBox("Would you like to close the program? (Recommended)", MsgBoxStyle.YesNo Or MsgBoxStyle.Information) = MsgBoxResult.Yes Then
                 Environment.Exit(EXIT_ABNORMAL)
             End If
-        Catch generatedExceptionName As System.Exception
+        Catch ex As System.Exception
             Environment.Exit(EXIT_ABNORMAL)
         End Try
 

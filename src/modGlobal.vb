@@ -131,9 +131,9 @@ Public Module modGlobal
             Static logFileName As String = ""
             Static SeqNum As Integer
             If logFileName.Length < 1 Then
-                Dim aString As String = Date.Today.Year & Format(Date.Today.Month, "00") & Format(Date.Today.Day, "00")
-                Dim bString As String = Format(Date.Now.Hour, "00") & Format(Date.Now.Minute, "00") & Format(Date.Now.Second, "00")
-                logFileName = "fenlerex_" & aString & "_" & bString & ".log"
+                Dim dateStamp As String = Date.Today.Year & Format(Date.Today.Month, "00") & Format(Date.Today.Day, "00")
+                Dim timeStamp As String = Format(Date.Now.Hour, "00") & Format(Date.Now.Minute, "00") & Format(Date.Now.Second, "00")
+                logFileName = "fenlerex_" & dateStamp & "_" & timeStamp & ".log"
             End If
 
             Dim logPath As String = GetLogPath()
@@ -277,7 +277,7 @@ Public Module modGlobal
     ''' theSize is 0 or not shorter than the string.
     ''' </summary>
     Friend Function SplitStringIntoFixedSizeStringArray(ByVal theString As String, ByVal theSize As Integer) As String()
-        Dim supportsArray() As String
+        Dim partsArray() As String
         If theString Is Nothing Then
             Return Nothing
         End If
@@ -292,17 +292,17 @@ Public Module modGlobal
         ' the last part may be short.
         Dim numberOfParts As Integer = CInt(Math.Ceiling(theString.Length / theSize))
         Dim totalLength As Integer = theString.Length
-        ReDim supportsArray(numberOfParts - 1)
+        ReDim partsArray(numberOfParts - 1)
         Dim StartPosition As Integer = 0
         For x As Integer = CInt(0) To CInt(numberOfParts - 1)
             If totalLength - StartPosition >= theSize Then
-                supportsArray(x) = theString.Substring(StartPosition, theSize)
+                partsArray(x) = theString.Substring(StartPosition, theSize)
             Else
-                supportsArray(x) = theString.Substring(StartPosition)
+                partsArray(x) = theString.Substring(StartPosition)
             End If
             StartPosition = StartPosition + theSize
         Next
-        Return supportsArray
+        Return partsArray
     End Function
 
     Public Sub SetFormDisplayStatus(ByVal theForm As Form, ByVal theMessage As String)
@@ -447,7 +447,7 @@ OpenLogFile:
 
             WriteLine(glngLogFile, strOutput)
 
-        Catch ex122 As Exception
+        Catch ex As Exception
         End Try
 
     End Sub
