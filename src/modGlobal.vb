@@ -294,7 +294,7 @@ Public Module modGlobal
         Dim totalLength As Integer = theString.Length
         ReDim partsArray(numberOfParts - 1)
         Dim StartPosition As Integer = 0
-        For x As Integer = CInt(0) To CInt(numberOfParts - 1)
+        For x As Integer = 0 To numberOfParts - 1
             If totalLength - StartPosition >= theSize Then
                 partsArray(x) = theString.Substring(StartPosition, theSize)
             Else
