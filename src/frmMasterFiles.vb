@@ -370,7 +370,7 @@ Public Class frmMasterFiles
             ' The grid is unbound first so it never keeps showing rows from before a clear, even
             ' when the clear stops early.
             DataGridView1.DataSource = Nothing
-            If cboDatabase.Text.ToString.Trim = "" Then
+            If cboDatabase.Text.Trim = "" Then
                 MsgBox("Please select a database.")
                 Return False
             End If
@@ -437,7 +437,7 @@ Public Class frmMasterFiles
             Try
                 ' These checks repeat those in ClearMasterfiles and matter when chkClear is
                 ' unchecked.
-                If cboDatabase.Text.ToString.Trim = "" Then
+                If cboDatabase.Text.Trim = "" Then
                     MsgBox("Please select a database.")
                     Exit Sub
                 End If
@@ -496,7 +496,7 @@ Public Class frmMasterFiles
                 End If
             End If
             Try
-                If cboDatabase.Text.ToString.Trim = "" Then
+                If cboDatabase.Text.Trim = "" Then
                     MsgBox("Please select a database.")
                     Exit Sub
                 End If
@@ -554,7 +554,7 @@ Public Class frmMasterFiles
                 End If
             End If
             Try
-                If cboDatabase.Text.ToString.Trim = "" Then
+                If cboDatabase.Text.Trim = "" Then
                     MsgBox("Please select a database.")
                     Exit Sub
                 End If
@@ -614,7 +614,7 @@ Public Class frmMasterFiles
                 End If
             End If
             Try
-                If cboDatabase.Text.ToString.Trim = "" Then
+                If cboDatabase.Text.Trim = "" Then
                     MsgBox("Please select a database.")
                     Exit Sub
                 End If
