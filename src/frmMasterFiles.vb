@@ -458,8 +458,7 @@ Public Class frmMasterFiles
                                     obj = objConstructor.Invoke(New Object() {})
                                     ' A new cache instance is made for every click, and the form
                                     ' keeps no reference to it.
-                                    Dim oneyearData = CallByName(obj, "GetAll", CallType.Method)
-                                    DataGridView1.DataSource = oneyearData
+                                    DataGridView1.DataSource = CallByName(obj, "GetAll", CallType.Method)
                                     Exit Sub
                                 Catch ex As Exception
                                     MsgBox("This function is not supported by this type of masterfile.")
@@ -517,8 +516,7 @@ Public Class frmMasterFiles
                                     obj = objConstructor.Invoke(New Object() {})
                                     ' The year is passed as its two-digit Code string, for example
                                     ' "07", not as a number.
-                                    Dim oneyearData = CallByName(obj, "GetAllForYear", CallType.Method, cboYear.SelectedValue.ToString)
-                                    DataGridView1.DataSource = oneyearData
+                                    DataGridView1.DataSource = CallByName(obj, "GetAllForYear", CallType.Method, cboYear.SelectedValue.ToString)
                                     Exit Sub
                                 Catch ex As Exception
                                     MsgBox("This function is not supported by this type of masterfile.")
@@ -575,8 +573,7 @@ Public Class frmMasterFiles
                                     obj = objConstructor.Invoke(New Object() {})
                                     ' The district is passed as its two-digit Code string, for
                                     ' example "03", not as a number.
-                                    Dim oneyearData = CallByName(obj, "GetAllForDistrict", CallType.Method, cboDist.SelectedValue.ToString)
-                                    DataGridView1.DataSource = oneyearData
+                                    DataGridView1.DataSource = CallByName(obj, "GetAllForDistrict", CallType.Method, cboDist.SelectedValue.ToString)
                                     Exit Sub
                                 Catch ex As Exception
                                     MsgBox("This function is not supported by this type of masterfile.")
@@ -637,8 +634,7 @@ Public Class frmMasterFiles
                                     ' by position, so this must follow the parameter order of
                                     ' GetAllForDistrictYear, and a mismatch only shows up as the
                                     ' "not supported" message.
-                                    Dim oneyearData = CallByName(obj, "GetAllForDistrictYear", CallType.Method, cboDist.SelectedValue.ToString, cboYear.SelectedValue.ToString)
-                                    DataGridView1.DataSource = oneyearData
+                                    DataGridView1.DataSource = CallByName(obj, "GetAllForDistrictYear", CallType.Method, cboDist.SelectedValue.ToString, cboYear.SelectedValue.ToString)
                                     Exit Sub
                                 Catch ex As Exception
                                     MsgBox("This function is not supported by this type of masterfile.")
