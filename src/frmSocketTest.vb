@@ -106,8 +106,7 @@ Partial Public Class frmSocketTest
         If _proxyMF01 Is Nothing OrElse Not _proxyMF01.Connected Then
             ' Uses the server type saved by the last Connect click. gbMulti stays disabled until
             ' ClientConnected, so Connect has always run before this button can be clicked.
-            Dim proxy = CreateSocket(sType, sName, _proxyCB1, "")
-            _proxyMF01 = proxy
+            _proxyMF01 = CreateSocket(sType, sName, _proxyCB1, "")
         Else
 
             Dim procString As String = txtMessage.Text
