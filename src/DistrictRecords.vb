@@ -57,7 +57,6 @@ Public Class DistrictRecords
             ' gives -1 and adds no rows.
             Dim recCount As Integer = UBound(holdRecs)
             For loopCount = 0 To recCount
-                Dim temp = holdRecs(loopCount)
                 ' Inits a new empty row based on current table schema  ''''
                 newDatarow = Me.glDistrictsDataSet.NewRow()
 
