@@ -815,7 +815,7 @@ Public Class AttachmentObjects
                 'Estimate for Percent Completed
                 Try
                     ' The same applies to the estimate, and an estimate left at 0 makes
-                    ' PercentComplete throw.
+                    ' PercentComplete return 0.
                     _HoldEstimate = CInt(Mid(pData, 86, 10).Trim())
                 Catch ex As Exception
                     'Keep it at 0
