@@ -1,7 +1,7 @@
 Imports LorroZo.WCFServices.Services.AttachmentObjects
 
 
-''' <summary>Attachments on MF01 (J8), the viewer (J9) and sockets for a client (J7), through the WCF service against the stand-in server.</summary>
+''' <summary>Attachments on MF01, the viewer and sockets for a client, through the WCF service against the stand-in server.</summary>
 Public Class AttachmentTests
 
     Private Shared Function Connected(client As WcfClient) As String

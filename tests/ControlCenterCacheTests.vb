@@ -1,4 +1,4 @@
-''' <summary>Through the control-center connection: the instance caches (J14) and the district records (J15).</summary>
+''' <summary>Through the control-center connection: the instance caches and the district records.</summary>
 Public Class ControlCenterCacheTests
 
     <Fact>

@@ -49,7 +49,7 @@ Public Class ControlCenterWindow
     End Function
 End Class
 
-''' <summary>The control-center connection (J2).</summary>
+''' <summary>The control-center connection.</summary>
 Public Class ControlCenterTests
 
     <Fact>

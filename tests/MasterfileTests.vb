@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 Imports LorroZo.TELTANORNetBase
 Imports MDC = LorroZo.WCFServices.Services.MasterfileDataCache
 
-''' <summary>The static masterfile caches (J10-J13) against the stand-in MF01 server's data/masterfiles.</summary>
+''' <summary>The static masterfile caches against the stand-in MF01 server's data/masterfiles.</summary>
 Public Class MasterfileTests
 
     ''' <summary>
