@@ -30,7 +30,7 @@ Public Class frmMain
     Public Sub TerminateApplication(ByVal sender As Object, ByVal reason As String) Implements LorroZo.TELTANORNetBase.ITerminator.TerminateApplication
         AttachService.ThreadSafeLogCorrespondence(Me, "Terminate called")
         ' Ends the whole process at once with exit code -1, after the log line above.
-        Environment.Exit(-1)
+        Environment.Exit(EXIT_ABORTIVE)
     End Sub
 
     Private Sub worker_DoWork(ByVal sender As Object, ByVal e As DoWorkEventArgs) Handles worker.DoWork
